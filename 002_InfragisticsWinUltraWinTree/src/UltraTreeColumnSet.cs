@@ -1,0 +1,2359 @@
+#region Using directives
+//
+
+using System;
+using System.Data;
+using System.Drawing;
+using System.Collections;
+using System.Globalization;
+
+
+
+using System.Reflection;
+using System.ComponentModel;
+using System.ComponentModel.Design.Serialization;
+using System.Runtime.Serialization;
+using System.Windows.Forms;
+using System.Windows.Forms.Design;
+using System.Runtime.Serialization.Formatters.Soap;
+
+using Infragistics.Shared;
+using Infragistics.Shared.Serialization;
+using Infragistics.Win;
+using Infragistics.Win.UltraWinTree;
+using Infragistics.Win.Layout; 
+
+
+#endregion Using directives
+
+namespace Infragistics.Win.UltraWinTree
+{
+	/// <summary>
+	/// Object used to specfies a set of columns.
+	/// </summary>
+	/// <remarks>
+	/// <p class="body">The <B>UltraTreeColumnSet</B> class is used to specify a collection of
+	/// related columns that can be displayed in an UltraTree.</p>
+	/// <p class="body">UltraTreeColumnSets are exposed by the UltraTreeColumnSetsCollection which 
+	/// you can access via the Override's <see cref="UltraTreeOverrideBase.ColumnSets"/> property.</p>
+	///	<p class="body">You specify which ColumnSet an UltraTreeNode should use by assigning it's
+	/// <see cref="UltraTreeNode.Key"/> property to the Key property of the UltraTreeColumnSet 
+	/// being used.</p>
+	///	<p class="body">The UltraTreeNode's other column-related properties such as ExpansionIndicatorColumn,
+	/// IsColumnSpanAdjustable, IsColumnSpanAdjustable, etc. would then configure and apply 
+	/// themselves to the UltraTreeColumnSet being used.</p>
+	/// <p class="body">You could similarly use a ColumnSet with your UltraTree.Override to apply these
+	/// same behaviors to every node in the UltraTree at the Override level.</p>
+	/// </remarks>
+	[Serializable( )]
+	[TypeConverter(typeof(UltraTreeColumnSet.UltraTreeColumnSetTypeConverter))]
+	public class UltraTreeColumnSet : 
+		KeyedSubObjectBase, 
+		ISerializable, IDeserializationCallback		
+	{
+		#region Constants and Readonly vars
+		//
+		// The default column header image size comes from the ultimate default values.
+		//
+		private static readonly System.Drawing.Size defaultColumnHeaderImageSize =
+			ColumnSettingsUltimateDefaults.ColumnHeaderImageSize;
+
+
+
+
+
+		#endregion // Constants and Readonly vars
+
+
+		#region Private Members
+
+		//
+		// owningControl will be set by UltraTree when the Layout property is set.
+		// It points to the UltraTree to which the layout belongs to.
+		//
+        /// <summary>
+        ///  Reference to the owning tree control
+        /// </summary>
+		protected UltraTree owningControl = null;
+
+		
+		private DefaultableBoolean allowSorting = DefaultableBoolean.Default;
+
+		
+		private GridBagLayoutAllowMoving  allowColMoving = GridBagLayoutAllowMoving.None;
+
+		
+		private LayoutSizing            allowCellSizing  = LayoutSizing.Default;
+
+		
+		private LayoutSizing            allowLabelSizing = LayoutSizing.Default;
+
+		
+		//
+		// The appearances of the cells and the column headers of this column set.
+		//
+		private AppearanceHolder        cellAppearanceHolder = null;
+		private AppearanceHolder        columnHeaderAppearanceHolder = null;
+
+		
+		private TreeColumnsCollection   columns = null;
+
+		
+		//
+		// The column that displays the node's text.
+		//
+		private UltraTreeNodeColumn nodeTextColumn = null;
+		private int nodeTextColumnIndex = -1;
+
+		
+		private NodeLayoutLabelPosition labelPosition = NodeLayoutLabelPosition.Default;
+		private NodeLayoutLabelStyle    labelStyle    = NodeLayoutLabelStyle.Default;
+
+		
+		private DefaultableBoolean cellWrapText = DefaultableBoolean.Default;
+
+		
+		private DefaultableBoolean showSortIndicators = DefaultableBoolean.Default;
+		private SortedColumnsCollection sortedColumns = null;
+        
+		
+		private string nullText = "";
+
+		private Size columnHeaderImageSize = defaultColumnHeaderImageSize;
+
+		
+		private UIElementBorderStyle borderStyleCell = UIElementBorderStyle.Default;
+
+		
+		//
+		// The border style for the column headers. 
+		//
+		private UIElementBorderStyle borderStyleColumnHeader = UIElementBorderStyle.Default;
+
+		//
+		// The layout manager that lays out the columns of this column set.
+		//
+		private ColumnSetLayoutManager layoutManager = null;
+
+		
+		//
+		// Resolves the col set based on UltraTreeOveride plus the node's final
+		// override settings.
+		//
+		private ColumnSetSettingsResolved settingsResolved = null;
+
+		//
+		// Keep track of the visible columns and update the collection when needed.
+		//
+		private int visibleColumnsVersion = 0;
+		private VisibleColumnsCollection visibleColumns = null;
+
+		
+		private GridBagLayoutAllowSpanSizing allowCellSpanSizing = GridBagLayoutAllowSpanSizing.None;
+		private GridBagLayoutAllowSpanSizing allowLabelSpanSizing = GridBagLayoutAllowSpanSizing.None;
+
+		
+		private HeaderStyle headerStyle = HeaderStyle.Default;
+
+		// Column auto generation in data binding mode.
+		// 
+		private bool isAutoGenerated = false;
+
+		// When any of the column related changes take place, the version is incremented
+		// which enables us not to have to regenerate the list of columns when the column
+		// set is asked for a list of visible columns.
+		//
+		private int listColumnsVersion = 0;
+
+		private ColumnAutoSizeMode columnAutoSizeMode = ColumnAutoSizeMode.Default;		
+
+		// Maps the serialized entry names to the deserialization switch cases.
+		//
+		private static Hashtable s_DeserializationLookupTable = null;
+
+		#endregion //Private Members
+
+		#region Constructors
+
+		/// <summary>
+		/// Constructor
+		/// </summary>
+		public UltraTreeColumnSet( ) : base( )
+		{
+		}
+
+		internal UltraTreeColumnSet( bool isAutoGenerated ) : base( )
+		{
+			this.isAutoGenerated = isAutoGenerated;
+		}
+
+		internal UltraTreeColumnSet( string key ) : base( key )
+		{
+		}
+		
+		internal UltraTreeColumnSet( UltraTree owningControl, string key ) : base( key )
+		{
+			this.owningControl = owningControl;
+		}
+		
+		internal UltraTreeColumnSet( UltraTree owningControl ) : base( )
+		{
+			this.owningControl = owningControl;
+		}
+
+		#endregion // Constructors
+
+		#region Public Properties
+			
+		/// <summary>
+		/// Determines whether a user can size columns in this column set, if the user interface allows that.
+		/// </summary>
+		/// <remarks>This property determines whether a user can size a column/cell by draging its borders.</remarks>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_AllowCellSizing") ] 
+		[ LocalizedCategory("LC_Behavior") ]
+		public LayoutSizing AllowCellSizing 
+		{
+			get
+			{
+				return this.allowCellSizing;
+			}
+
+			set
+			{
+				if ( value != this.allowCellSizing )
+				{
+					this.allowCellSizing = value;
+					this.NotifyPropChange( PropertyIds.AllowCellSizing );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeAllowCellSizing( )
+		{
+			return LayoutSizing.Default != this.allowCellSizing;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetAllowCellSizing() 
+		{
+			this.AllowCellSizing = LayoutSizing.Default;
+		}
+
+		#region AlloCellSpanSizing
+
+		/// <summary>
+		/// Determines if a cell is allowed to span multiple columns during span resizing.
+		/// </summary>
+		/// <remarks>
+		/// <p class="body">This members specifies which cells may be sized by allowing the user to drag the border between
+		/// merged cells. By default this is set to 'None' and span sizing is disabled.</p>
+		/// <p class="body">The <b>AllowSpanSizing</b> property determines if a user can span across multiple columns when
+		/// resizing a column and the "AllowColSpanning" property is set to allow column spanning.</p>
+		/// <seealso cref="UltraTreeColumnSet.AllowLabelSpanSizing"/>
+		/// </remarks>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_AllowCellSpanSizing") ] 
+		[ LocalizedCategory("LC_Behavior") ]
+		public GridBagLayoutAllowSpanSizing AllowCellSpanSizing 
+		{
+			get
+			{
+				return this.allowCellSpanSizing;
+			}
+
+			set
+			{
+				if ( value != this.allowCellSpanSizing )
+				{
+					this.allowCellSpanSizing = value;
+					this.NotifyPropChange( PropertyIds.AllowCellSpanSizing );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeAllowCellSpanSizing( )
+		{
+			return GridBagLayoutAllowSpanSizing.None != this.allowCellSpanSizing;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetAllowCellSpanSizing() 
+		{
+			this.AllowCellSpanSizing = GridBagLayoutAllowSpanSizing.None;
+		}
+		#endregion AlloCellSpanSizing
+
+		#region AlloColMoving
+
+		/// <summary>
+		/// Determines whether a user can move columns in this column set, if the user interface allows that.
+		/// </summary>
+		/// <remarks>This property determines whether a user can move a column by draging its borders.</remarks>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_AllowColMoving") ] 
+		[ LocalizedCategory("LC_Behavior") ]
+		public GridBagLayoutAllowMoving AllowColMoving 
+		{
+			get
+			{
+				return this.allowColMoving;
+			}
+
+			set
+			{
+				if ( value != this.allowColMoving )
+				{
+					this.allowColMoving = value;
+					this.NotifyPropChange( PropertyIds.AllowColMoving );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeAllowColMoving( )
+		{
+			return GridBagLayoutAllowMoving.None != this.allowColMoving;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetAllowColMoving() 
+		{
+			this.AllowColMoving = GridBagLayoutAllowMoving.None;
+		}
+		#endregion AlloColMoving
+
+		#region AllowLabelSizing
+
+		/// <summary>
+		/// Determines whether a user can size labels in this column set, if the user interface allows that.
+		/// </summary>
+		/// <remarks>This property determines whether a user can size a label by draging its borders.</remarks>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_AllowLabelSizing") ] 
+		[ LocalizedCategory("LC_Behavior") ]
+		public LayoutSizing AllowLabelSizing 
+		{
+			get
+			{
+				return this.allowLabelSizing;
+			}
+
+			set
+			{
+				if ( value != this.allowLabelSizing )
+				{
+					this.allowLabelSizing = value;
+					this.NotifyPropChange( PropertyIds.AllowLabelSizing );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeAllowLabelSizing( )
+		{
+			return LayoutSizing.Default != this.allowLabelSizing;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetAllowLabelSizing() 
+		{
+			this.AllowLabelSizing = LayoutSizing.Default;
+		}
+		#endregion AllowLabelSizing
+
+		#region AllowLabelSpanSizing
+
+		/// <summary>
+		/// Determines if a label is allowed to span multiple columns during span resizing.
+		/// </summary>
+		/// <remarks>
+		/// <p class="body">This members specifies which labels may be sized by allowing the user to drag the border between
+		/// merged labels. By default this is set to 'None' and span sizing is disabled.</p>
+		/// <p class="body">The <b>AllowSpanSizing</b> property determines if a user can span across multiple columns when
+		/// resizing a column and the "AllowColSpanning" property is set to allow column spanning.</p>
+		/// <seealso cref="UltraTreeColumnSet.AllowCellSpanSizing"/>
+		/// </remarks>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_AllowLabelSpanSizing") ] 
+		[ LocalizedCategory("LC_Behavior") ]
+		public GridBagLayoutAllowSpanSizing AllowLabelSpanSizing 
+		{
+			get
+			{
+				return this.allowLabelSpanSizing;
+			}
+
+			set
+			{
+				if ( value != this.allowLabelSpanSizing )
+				{
+					this.allowLabelSpanSizing = value;
+					this.NotifyPropChange( PropertyIds.AllowLabelSpanSizing );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeAllowLabelSpanSizing( )
+		{
+			return GridBagLayoutAllowSpanSizing.None != this.allowLabelSpanSizing;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetAllowLabelSpanSizing() 
+		{
+			this.AllowLabelSpanSizing = GridBagLayoutAllowSpanSizing.None;
+		}
+		#endregion AllowLabelSpanSizing
+
+		#region AllowSorting
+
+		/// <summary>
+		/// Determines if a user can sort this column set.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_AllowSorting") ] 
+		[ LocalizedCategory("LC_Behavior") ]
+		public DefaultableBoolean AllowSorting 
+		{
+			get
+			{
+				return this.allowSorting;
+			}
+
+			set
+			{
+				if ( value != this.allowSorting )
+				{
+					this.allowSorting = value;
+					this.NotifyPropChange( PropertyIds.AllowSorting );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeAllowSorting( )
+		{
+			return DefaultableBoolean.Default != this.allowSorting;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetAllowSorting() 
+		{
+			this.AllowSorting = DefaultableBoolean.Default;
+		}
+		#endregion AllowSorting
+
+		#region BorderStyleCell
+
+		/// <summary>
+		/// Specifies the border style of 'cells' in this column set.
+		/// </summary>
+		[ LocalizedCategory("LC_Behavior") ]
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_BorderStyleCell") ]
+		public UIElementBorderStyle BorderStyleCell
+		{
+			get
+			{
+				return this.borderStyleCell;
+			}
+			set
+			{
+				if ( this.borderStyleCell != value )
+				{
+					this.borderStyleCell = value;
+
+					this.NotifyPropChange( PropertyIds.BorderStyleCell );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeBorderStyleCell( )
+		{
+			return UIElementBorderStyle.Default != this.borderStyleCell;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetBorderStyleCell() 
+		{
+			this.BorderStyleCell = UIElementBorderStyle.Default;
+		}
+		#endregion BorderStyleCell
+
+		#region BorderStyleColumnHeader
+
+		/// <summary>
+		/// Specifies the border style of the column headers in this column set.
+		/// </summary>
+		[ LocalizedCategory("LC_Behavior") ]
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_BorderStyleColumnHeader") ]
+		public UIElementBorderStyle BorderStyleColumnHeader
+		{
+			get
+			{
+				return this.borderStyleColumnHeader;
+			}
+			set
+			{
+				if ( this.borderStyleColumnHeader != value )
+				{
+					this.borderStyleColumnHeader = value;
+					this.NotifyPropChange( PropertyIds.BorderStyleColumnHeader );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeBorderStyleColumnHeader( )
+		{
+			return UIElementBorderStyle.Default != this.borderStyleColumnHeader;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetBorderStyleColumnHeader() 
+		{
+			this.BorderStyleColumnHeader = UIElementBorderStyle.Default;
+		}
+		#endregion BorderStyleColumnHeader
+
+		#region Appearance Property stuff
+
+		/// <summary>
+		/// Cell specific appearances.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_CellAppearance") ]
+		[ LocalizedCategory("LC_Appearance") ]
+		public AppearanceBase CellAppearance 
+		{
+			get
+			{
+				if ( null == this.cellAppearanceHolder )
+				{
+					this.cellAppearanceHolder = new AppearanceHolder();
+					// This subscription lets changes inside the appearance bubble up through
+					// OnSubObjectPropChanged.
+					this.cellAppearanceHolder.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+				}
+
+				// The holder is bound to the control's Appearances only when an owner exists.
+				// Until then the appearance stays local to the holder.
+				if ( null == this.cellAppearanceHolder.Collection && null != this.owningControl )
+					this.cellAppearanceHolder.Collection = this.owningControl.Appearances;
+
+				return this.cellAppearanceHolder.Appearance;
+			}
+			
+			set
+			{
+				if ( null == this.cellAppearanceHolder )
+				{
+					this.cellAppearanceHolder = new AppearanceHolder();
+					this.cellAppearanceHolder.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+				}
+
+				if ( value != this.cellAppearanceHolder.Appearance)
+				{
+					this.cellAppearanceHolder.Appearance = value;
+					this.NotifyPropChange( PropertyIds.CellAppearance );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Indicates whether we have a non-default appearance associated with this object. Primarily used by the designer.
+		/// </summary>
+		[ Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden) ]
+		public bool HasCellAppearance 
+		{
+			get
+			{
+				return 	( null != this.cellAppearanceHolder ) &&
+						this.cellAppearanceHolder.HasAppearance;
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeCellAppearance( )
+		{
+			// An existing holder whose appearance is all defaults is not written out.
+			return this.HasCellAppearance && this.cellAppearanceHolder.ShouldSerialize( );
+		}
+
+		/// <summary>
+		/// Call this method to reset the Appearance property to its default value
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetCellAppearance() 
+		{
+			// Nothing is raised when no appearance was ever created.
+			if ( this.HasCellAppearance )
+			{
+				this.cellAppearanceHolder.Reset( );
+				this.NotifyPropChange( PropertyIds.CellAppearance );
+			}
+		}
+		
+		/// <summary>
+		/// Specifies if a cell in this column set wraps its text to the next line.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_CellWrapText") ]
+		[ LocalizedCategory("LC_Behavior") ]
+		public DefaultableBoolean CellWrapText 
+		{
+			get
+			{
+				return this.cellWrapText;
+			}
+
+			set
+			{
+				if (value != this.cellWrapText )
+				{
+					this.cellWrapText = value;
+					this.NotifyPropChange( PropertyIds.CellWrapText );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeCellWrapText()
+		{
+			return DefaultableBoolean.Default != this.cellWrapText;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetCellWrapText() 
+		{
+			this.CellWrapText = DefaultableBoolean.Default;
+		}
+		#endregion Appearance Property stuff
+
+		#region ColumnAutoSizeMode
+
+		/// <summary>
+		/// Auto sizes the columns.
+		/// </summary>
+		/// <remarks>
+		/// <p class="body">This members specifies if and when to size the columns to content.</p>
+		/// </remarks>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_ColumnAutoSizeMode") ] 
+		[ LocalizedCategory("LC_Behavior") ]
+		public ColumnAutoSizeMode ColumnAutoSizeMode
+		{
+			get
+			{
+				return this.columnAutoSizeMode;
+			}
+
+			set
+			{
+				if ( value != this.columnAutoSizeMode )
+				{
+					this.columnAutoSizeMode = value;					
+					this.NotifyPropChange( PropertyIds.ColumnAutoSizeMode );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeColumnAutoSizeMode( )
+		{
+			return ColumnAutoSizeMode.Default != this.columnAutoSizeMode;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetColumnAutoSizeMode( ) 
+		{
+			this.ColumnAutoSizeMode = ColumnAutoSizeMode.Default;
+		}
+		#endregion ColumnAutoSizeMode
+
+		#region ColumnHeaderAppearance
+
+		/// <summary>
+		/// Column header('label.Col') specific appearances.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_ColumnHeaderAppearance") ]
+		[ LocalizedCategory("LC_Appearance") ]
+		public AppearanceBase ColumnHeaderAppearance 
+		{
+			get
+			{
+				if ( null == this.columnHeaderAppearanceHolder )
+				{
+					this.columnHeaderAppearanceHolder = new AppearanceHolder();
+					this.columnHeaderAppearanceHolder.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+				}
+
+				// This binds the holder to the control's shared Appearances in the same way as
+				// CellAppearance.
+				if ( null == this.columnHeaderAppearanceHolder.Collection && null != this.owningControl )
+					this.columnHeaderAppearanceHolder.Collection = this.owningControl.Appearances;
+
+				return this.columnHeaderAppearanceHolder.Appearance;
+			}
+			
+			set
+			{
+				if ( null == this.columnHeaderAppearanceHolder )
+				{
+					this.columnHeaderAppearanceHolder = new AppearanceHolder();
+					this.columnHeaderAppearanceHolder.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+				}
+
+				if ( value != this.columnHeaderAppearanceHolder.Appearance)
+				{
+					this.columnHeaderAppearanceHolder.Appearance = value;
+					this.NotifyPropChange( PropertyIds.ColumnHeaderAppearance );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Indicates whether we have a non-default appearance associated with this object. Primarily used by the designer
+		/// </summary>
+		[ Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden) ]
+		public bool HasColumnHeaderAppearance 
+		{
+			get
+			{
+				return 	( null != this.columnHeaderAppearanceHolder ) &&
+						this.columnHeaderAppearanceHolder.HasAppearance;
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeColumnHeaderAppearance( )
+		{
+			return this.HasColumnHeaderAppearance && this.columnHeaderAppearanceHolder.ShouldSerialize( );
+		}
+
+		/// <summary>
+		/// Call this method to reset the Appearance property to its default value
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetColumnHeaderAppearance() 
+		{
+			if ( this.HasColumnHeaderAppearance )
+			{
+				this.columnHeaderAppearanceHolder.Reset( );
+				this.NotifyPropChange( PropertyIds.ColumnHeaderAppearance );
+			}
+		}
+		#endregion ColumnHeaderAppearance
+
+		#region ColumnHeaderImageSize
+
+		/// <summary>
+		/// Specifies the size of column header(label.col) images for this column set which have been 
+		/// specified via the <see cref="UltraTreeColumn.HeaderImage"/>.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_ColumnHeaderImageSize") ] 
+		[ LocalizedCategory("LC_Behavior") ]
+		public Size ColumnHeaderImageSize 
+		{
+			get
+			{
+				return this.columnHeaderImageSize;
+			}
+
+			set
+			{
+				if ( value != this.columnHeaderImageSize )
+				{
+					this.columnHeaderImageSize = value;
+					this.NotifyPropChange( PropertyIds.ColumnHeaderImageSize );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeColumnHeaderImageSize( )
+		{
+			// Comparing with the ultimate default keeps this in step with the field initializer
+			// and with ResetColumnHeaderImageSize.
+			return this.columnHeaderImageSize != ColumnSettingsUltimateDefaults.ColumnHeaderImageSize;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetColumnHeaderImageSize() 
+		{
+			this.ColumnHeaderImageSize = ColumnSettingsUltimateDefaults.ColumnHeaderImageSize;
+		}
+		#endregion ColumnHeaderImageSize
+
+		#region Columns
+
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_Columns") ]
+		[ LocalizedCategory("LC_Behavior") 
+		  , DesignerSerializationVisibility(DesignerSerializationVisibility.Content)
+		]
+		public TreeColumnsCollection Columns
+		{
+			get
+			{
+				// The collection is created on first access. Use HasColumns to test for columns
+				// without forcing that allocation.
+				if ( null == this.columns )
+				{
+					this.columns = new TreeColumnsCollection( this );
+
+					this.columns.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+				}
+				return this.columns;
+			}
+		}
+
+		internal bool HasColumns
+		{
+			get
+			{
+				return null != this.columns && this.columns.Count > 0;
+			}
+		}
+
+		// ShouldSerializeColumns is used when serializing and design-time code serialization.
+		// ResetColumns used by design-time code serialization.
+		//
+		private bool ShouldSerializeColumns( )
+		{
+			return null != this.columns && this.columns.ShouldSerialize( );
+		}
+
+		private void ResetColumns() 
+		{
+			// An empty but allocated collection is left in place, and no change is raised for it.
+			if ( this.HasColumns )
+			{
+				this.columns.Clear( );
+				// The handler is detached before the collection is dropped, so a discarded
+				// collection cannot raise events into this set.
+				this.columns.SubObjectPropChanged -= this.SubObjectPropChangeHandler;
+
+				this.columns = null;
+
+				this.NotifyPropChange( PropertyIds.Columns );
+			}
+		}
+		#endregion Columns
+
+		#region ColumnSet
+
+		[ Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden) ]
+		public UltraTree Control
+		{
+			get
+			{
+				return this.owningControl;
+			}
+		}
+		
+		/// <summary>
+		/// Returns the UltraTreeColumnSettings object.
+		/// </summary>
+		[ Browsable( false ) ]
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+		public UltraTreeColumnSettings ColumnSettings
+		{
+			get
+			{
+				if ( null == this.owningControl )
+					return null;
+
+				return this.owningControl.ColumnSettings;
+			}
+		}
+		#endregion ColumnSet
+
+		#region ExpansionIndicatorColumn
+
+		/// <summary>
+		/// Specifies which column the ExpansionIndicator should appear on.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_ExpansionIndicatorColumn") ]
+		[ LocalizedCategory("LC_Behavior") ]
+		[Browsable(false)]
+		[DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)]
+		public UltraTreeNodeColumn ExpansionIndicatorColumn
+		{
+			get
+			{
+				UltraTreeColumnSet columnSet = this;
+
+				// find the first column whose CanShowExpansionIndicator is not false
+				//
+				for (int i = 0; i < columnSet.VisibleColumns.Count; i++)
+				{
+					UltraTreeNodeColumn column = columnSet.VisibleColumns[i];
+
+					if ( column.SettingsResolved.CanShowExpansionIndicator )
+						return column;
+				}
+
+				return null;
+			}
+		}
+		#endregion ExpansionIndicatorColumn
+
+		#region HeaderStyle
+
+		/// <summary>
+		/// Determines the column heading style for columns in this column set.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_HeaderStyle") ]
+		[ LocalizedCategory("LC_Behavior") ]
+		public HeaderStyle HeaderStyle
+		{
+			get
+			{
+				return this.headerStyle;
+			}
+
+			set
+			{
+				if ( value != this.headerStyle )
+				{
+					this.headerStyle = value;
+					this.NotifyPropChange( PropertyIds.HeaderStyle );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeHeaderStyle( )
+		{
+			return HeaderStyle.Default != this.headerStyle;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+        [ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetHeaderStyle() 
+		{
+			this.HeaderStyle = HeaderStyle.Default;
+		}
+
+		/// <summary>
+		/// Indicates whether this column set is generated by the tree automatically.
+		/// </summary>
+		/// <remarks>
+		/// <p class="body">This flag indicates whether this column set is generated by the
+		/// tree automatically. The tree generates column sets automatically when it is bound 
+		/// to a data source.
+		/// </p>
+		/// </remarks>
+		[ EditorBrowsable(EditorBrowsableState.Advanced ) ]
+		[ DefaultValue( false ) ]
+		[LocalizedDescription("LD_P_UltraTreeColumnSet_IsAutoGenerated")]
+		[LocalizedCategory("LC_Behavior")]
+		[Browsable( false )]
+		public bool IsAutoGenerated
+		{
+			get
+			{
+				return this.isAutoGenerated;
+			}
+			set
+			{
+				// This changes no version and raises no notification, unlike the other setters.
+				if ( this.isAutoGenerated != value )
+				{
+					this.isAutoGenerated = value;
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Advanced ) ]
+		protected bool ShouldSerializeIsAutoGenerated( )
+		{
+			// Only true is written out, because false is the default.
+			return this.isAutoGenerated;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+        [ EditorBrowsable( EditorBrowsableState.Advanced ) ]
+		public void ResetIsAutoGenerated( )
+		{
+			this.isAutoGenerated = false;
+		}
+		#endregion HeaderStyle
+
+		#region LabelPosition
+
+		/// <summary>
+		/// Determines where labels are positioned within their associated columns.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_LabelPosition") ]
+		[ LocalizedCategory("LC_Behavior") ]
+		public NodeLayoutLabelPosition LabelPosition 
+		{
+			get
+			{
+				return this.labelPosition;
+			}
+
+			set
+			{
+				if ( value != this.labelPosition )
+				{
+					this.labelPosition = value;
+					this.NotifyPropChange( PropertyIds.LabelPosition );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeLabelPosition( )
+		{
+			return NodeLayoutLabelPosition.Default != this.labelPosition;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetLabelPosition() 
+		{
+			this.LabelPosition = NodeLayoutLabelPosition.Default;
+		}
+		#endregion LabelPosition
+
+		#region LabelStyle
+
+		/// <summary>
+		/// Determines the style of column headings for columns in this column set.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_LabelStyle") ]
+		[ LocalizedCategory("LC_Behavior") ]
+		public NodeLayoutLabelStyle LabelStyle
+		{
+			get
+			{
+				return this.labelStyle;
+			}
+
+			set
+			{
+				if ( value != this.labelStyle )
+				{
+					this.labelStyle = value;
+					this.NotifyPropChange( PropertyIds.LabelStyle );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeLabelStyle( )
+		{
+			return NodeLayoutLabelStyle.Default != this.labelStyle;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetLabelStyle() 
+		{
+			this.LabelStyle = NodeLayoutLabelStyle.Default;
+		}
+		#endregion LabelStyle
+
+		#region NodeTextColumn
+
+		/// <summary>
+		/// Determines which column(s) should display the associated <see cref="UltraTreeNode.Text"/>.
+		/// </summary>
+		/// <remarks>
+		/// <p class="body">If the column's visibility is set to Hidden the Text will not be shown for the node.</p>
+		/// </remarks>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_NodeTextColumn") ]
+		[ LocalizedCategory("LC_Behavior") ]
+		[ DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden) 
+		  ,TypeConverter(typeof(System.ComponentModel.TypeConverter))
+		  ,Editor( typeof( Infragistics.Win.UltraWinTree.Design.UltraTreeNodeTextColumnTypeEditor ), typeof( System.Drawing.Design.UITypeEditor ) )
+		]
+		public UltraTreeNodeColumn NodeTextColumn
+		{
+			get
+			{
+				// Account for the NodeTextColumn property trying to point to
+				// a column not belonging to this column set.
+				//
+				if ( -1 != this.nodeTextColumnIndex )
+				{
+					TreeColumnsCollection colsCollection = this.HasColumns ? this.Columns : null;
+					if ( null != colsCollection )
+					{
+						// An out-of-range index is dropped: the pending index is cleared and
+						// nodeTextColumn keeps its previous value.
+						if ( this.nodeTextColumnIndex >= 0 && this.nodeTextColumnIndex < colsCollection.Count )
+							this.nodeTextColumn = colsCollection[ this.nodeTextColumnIndex ];
+						// The index is consumed only once columns exist. While Columns is empty it
+						// stays pending for a later read.
+						this.nodeTextColumnIndex = -1;
+					}
+				}
+
+				return this.nodeTextColumn;
+			}
+
+			set
+			{
+				if ( value != this.nodeTextColumn )
+				{
+					// Account for the NodeTextColumn property trying to point to
+					// a column not belonging to this column set.
+					//
+					TreeColumnsCollection colsCollection = this.HasColumns ? this.Columns : null;
+					// The column must already be in this set's Columns. Assigning null is always
+					// allowed and clears the node text column.
+					if ( null != value && ( null == colsCollection || !colsCollection.Contains( value ) ) )
+						throw new Exception( SR.GetString( "LD_Exception_UltraTreeNodeColumnSet_NodeTextColumn" ) );
+
+					this.nodeTextColumn = value;
+					this.nodeTextColumnIndex = -1;
+					this.NotifyPropChange( PropertyIds.NodeTextColumn );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ), DesignerSerializationVisibility(DesignerSerializationVisibility.Visible) ]
+		protected bool ShouldSerializeNodeTextColumn( )
+		{
+			// The getter runs here, so a valid pending index also counts as something to
+			// serialize.
+			return null != this.NodeTextColumn;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetNodeTextColumn() 
+		{
+			this.NodeTextColumn = null;
+		}
+
+		/// <summary>
+		/// Indentifies column that will display the node's 'Text' property.
+		/// </summary>
+        [DesignerSerializationVisibility(DesignerSerializationVisibility.Visible)]
+		[ Browsable( false ) ]
+
+		[ EditorBrowsable(EditorBrowsableState.Advanced  ) ]
+		public int NodeTextColumnIndex
+		{
+			get
+			{
+				// When no column is resolved, this returns the pending index, which is -1 if none
+				// was set.
+				return null != this.NodeTextColumn ? this.NodeTextColumn.Index : this.nodeTextColumnIndex;
+			}
+
+			set
+			{
+				// This only stores the index, with no range check and no change notification. The
+				// NodeTextColumn getter applies it later.
+				this.nodeTextColumnIndex = value;
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+        [ Browsable( false ) ]
+		[ EditorBrowsable( EditorBrowsableState.Advanced ) ]
+		protected bool ShouldSerializeNodeTextColumnIndex( )
+		{
+			// The index is persisted under the same condition as the column, so code serialization
+			// can restore it before the columns exist.
+			return this.ShouldSerializeNodeTextColumn( );
+		}
+		#endregion NodeTextColumn
+
+		# region NullText
+
+		/// <summary>
+		/// Specifies the text string that is displayed in place of a null string in a cell of this type.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_NullText") ]
+		[ LocalizedCategory("LC_Behavior") ]
+		public string NullText
+		{
+			get
+			{
+				// Null is normalised to empty on read, so ResetNullText can assign null while
+				// callers still never see it.
+				if (this.nullText == null)
+					this.nullText = string.Empty;
+				return this.nullText;
+			}
+
+			set
+			{
+				// After ResetNullText stores null, a later set of "" differs from the stored null
+				// and raises a change even though the text looks unchanged.
+				if ( value != this.nullText)
+				{
+					this.nullText = value;
+					this.NotifyPropChange( PropertyIds.NullText );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeNullText( )
+		{
+			// Empty and null both count as the default, so only non-empty text is written out.
+			return null != this.nullText && this.nullText.Length > 0;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetNullText() 
+		{
+			this.NullText = null;
+		}
+		#endregion 
+
+		#region ParentColumnSetsCollection
+
+		[ Browsable(false), DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden) ]
+		public ColumnSetsCollection ParentColumnSetsCollection
+		{
+			get
+			{
+				// This assumes ColumnSettings is not null whenever an owning control exists.
+				return null != this.owningControl ? this.owningControl.ColumnSettings.ColumnSets : null;
+			}
+		}
+		#endregion ParentColumnSetsCollection
+
+		#region ShowSortIndicators
+
+		/// <summary>
+		/// Specifies if a sort indicator is shown in column headers for this column set.
+		/// </summary>
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_ShowSortIndicators") ]
+		[ LocalizedCategory("LC_Behavior") ]
+		public DefaultableBoolean ShowSortIndicators
+		{
+			get
+			{
+				return this.showSortIndicators;
+			}
+			set
+			{
+				if (value != this.showSortIndicators )
+				{
+					this.showSortIndicators = value;
+					this.NotifyPropChange( PropertyIds.ShowSortIndicators );
+				}
+			}
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		protected bool ShouldSerializeShowSortIndicators( )
+		{
+			return DefaultableBoolean.Default != this.showSortIndicators;
+		}
+
+		/// <summary>
+		/// Used for deserializing
+		/// </summary>
+		[ EditorBrowsable( EditorBrowsableState.Never ) ]
+		public void ResetShowSortIndicators() 
+		{
+			this.ShowSortIndicators = DefaultableBoolean.Default;
+		}
+		#endregion ShowSortIndicators
+
+		#region SortedColumns
+
+		[ LocalizedDescription("LD_P_UltraTreeColumnSet_SortedColumns") ]
+		[ LocalizedCategory("LC_Behavior") 
+		  , Browsable( false )
+		  , DesignerSerializationVisibility(DesignerSerializationVisibility.Hidden)
+		]
+		public SortedColumnsCollection SortedColumns
+		{
+			get
+			{
+				if ( null == this.sortedColumns )
+				{
+					this.sortedColumns = new SortedColumnsCollection( this );
+					this.sortedColumns.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+				}
+
+				return this.sortedColumns;
+			}
+		}
+
+		internal bool HasSortedColumns
+		{
+			get
+			{
+				return null != this.sortedColumns && this.sortedColumns.Count > 0;
+			}
+		}
+
+		// ShouldSerializeSortedColumns is used when serializing and design-time code serialization.
+		// ResetSortedColumns used by design-time code serialization.
+		//
+		private bool ShouldSerializeSortedColumns( )
+		{
+			return null != this.sortedColumns && this.sortedColumns.ShouldSerialize( );
+		}
+
+		private void ResetSortedColumns() 
+		{
+			if ( this.HasSortedColumns )
+			{
+				this.sortedColumns.Clear( );
+				this.sortedColumns.SubObjectPropChanged -= this.SubObjectPropChangeHandler;
+
+				this.sortedColumns = null;
+
+				this.NotifyPropChange( PropertyIds.SortedColumns );
+			}
+		}
+		#endregion SortedColumns
+
+		#region VisibleColumns
+
+		// The VisibleColumns collection is verified every time it's accessed so it
+		// reflects the current visibility of the columns.
+		//
+		internal VisibleColumnsCollection VisibleColumns
+		{
+			get
+			{
+				if ( this.visibleColumns == null )
+					this.visibleColumns = new VisibleColumnsCollection( this );
+
+				// VerifyCollection runs on every access, so callers always see the current
+				// visibility without needing to invalidate the collection.
+				this.visibleColumns.VerifyCollection( );
+
+				return this.visibleColumns;
+			}
+		}
+		#endregion VisibleColumns
+
+		internal bool DesignMode
+		{
+			get
+			{
+				return null != this.owningControl ? this.owningControl.IsDesignMode : false;
+			}
+		}
+		#region LayoutManager
+
+		internal ColumnSetLayoutManager LayoutManager
+		{
+			get
+			{
+				if ( null == this.layoutManager )
+					this.layoutManager = new ColumnSetLayoutManager( this );
+
+				return this.layoutManager;
+			}
+		}
+		#endregion LayoutManager
+
+		#region SettingsResolved
+
+		// Resolves the col set based on UltraTreeOveride plus the node's final
+		// override settings.
+		//
+		internal ColumnSetSettingsResolved SettingsResolved
+		{
+			get
+			{
+				if ( null == this.settingsResolved )
+					this.settingsResolved = new ColumnSetSettingsResolved( this );
+
+				return this.settingsResolved;
+			}
+		}
+		#endregion SettingsResolved
+
+		#region VisibleColumnsVersion
+
+		internal int VisibleColumnsVersion
+		{
+			get
+			{
+				return this.visibleColumnsVersion;
+			}
+		}
+
+		// Increments the visibleColumnsVersion and accounts for the overflow.
+		//
+		private void BumpVisibleColumnsVersion( )
+		{
+			// The counter wraps to zero instead of overflowing. Readers compare versions for
+			// inequality only, so after int.MaxValue, 0 still counts as a change.
+			if ( int.MaxValue == this.visibleColumnsVersion )
+				this.visibleColumnsVersion = 0;
+			else
+                this.visibleColumnsVersion++;
+		}
+		#endregion VisibleColumnsVersion
+
+		#region IsRootColumnSet
+
+		// Returns true if this is the root column set of the ColumnSettings.
+		//
+		internal bool IsRootColumnSet
+		{
+			get
+			{
+				return null != this.ColumnSettings && this.ColumnSettings.RootColumnSet == this;
+			}
+		}
+		#endregion IsRootColumnSet
+
+		#region ListColumnsVersion
+
+		internal int ListColumnsVersion
+		{
+			get
+			{
+				return this.listColumnsVersion;
+			}
+		}
+
+		private void BumpListColumnsVersion( )
+		{
+			// This wraps the same way as BumpVisibleColumnsVersion, so the version never goes
+			// negative and never throws under checked arithmetic.
+			if ( int.MaxValue == this.listColumnsVersion )
+				this.listColumnsVersion = 0;
+			else
+                this.listColumnsVersion++;
+		}
+		#endregion // ListColumnsVersion
+
+		/// <summary>
+		/// Resets all the cusomizable properties of the column set back to their default values and
+		/// clears the columns collection.
+		/// </summary>
+		public void Reset( )
+		{
+			this.ResetAllowCellSizing( );
+			this.ResetAllowCellSpanSizing( );
+			this.ResetAllowColMoving( );
+			this.ResetAllowLabelSizing( );
+			this.ResetAllowLabelSpanSizing( );
+			this.ResetAllowSorting( );
+			this.ResetBorderStyleCell( );
+			this.ResetBorderStyleColumnHeader( );
+			this.ResetCellAppearance( );
+			this.ResetCellWrapText( );
+			this.ResetColumnAutoSizeMode();
+			this.ResetColumnHeaderAppearance( );
+			this.ResetColumnHeaderImageSize( );
+			// Columns are cleared before NodeTextColumn is reset, and at that point the setter
+			// accepts the null reference because null is always allowed.
+			this.ResetColumns( );
+			this.ResetHeaderStyle( );
+			// Key and Tag come from the base class. They are reset here too, so deserialization
+			// starts from a blank object.
+			this.ResetKey( );
+			this.ResetLabelPosition( );
+			this.ResetLabelStyle( );
+			this.ResetNodeTextColumn( );
+			this.ResetNullText( );
+			this.ResetShowSortIndicators( );
+			this.ResetSortedColumns( );
+			this.ResetTag( );            
+		}
+
+		/// <summary>
+		/// Returns true if any of the column set's peroperties have been changed from their 
+		/// default values or the column set's columns collection is not empty.
+		/// </summary>
+		/// <returns></returns>
+		public bool ShouldSerialize( )
+		{
+			// This must list the same members that GetObjectData writes. Otherwise a set could
+			// report nothing to serialize while still holding state.
+			return 	this.ShouldSerializeAllowCellSizing( ) ||
+					this.ShouldSerializeAllowCellSpanSizing( ) ||
+					this.ShouldSerializeAllowColMoving( ) ||
+					this.ShouldSerializeAllowLabelSizing( ) ||
+					this.ShouldSerializeAllowLabelSpanSizing( ) ||
+					this.ShouldSerializeAllowSorting( ) ||
+					this.ShouldSerializeBorderStyleCell( ) ||
+					this.ShouldSerializeBorderStyleColumnHeader( ) ||
+					this.ShouldSerializeCellAppearance( ) ||
+					this.ShouldSerializeCellWrapText( ) ||
+					this.ShouldSerializeColumnAutoSizeMode() ||
+					this.ShouldSerializeColumnHeaderAppearance( ) ||
+					this.ShouldSerializeColumnHeaderImageSize( ) ||
+					this.ShouldSerializeColumns( ) ||
+					this.ShouldSerializeHeaderStyle( ) ||
+					this.ShouldSerializeKey( ) ||
+					this.ShouldSerializeLabelPosition( ) ||
+					this.ShouldSerializeLabelStyle( ) ||
+					this.ShouldSerializeNodeTextColumn( ) ||
+					this.ShouldSerializeNullText( ) ||
+					this.ShouldSerializeShowSortIndicators( ) ||
+					this.ShouldSerializeSortedColumns( ) ||
+					this.ShouldSerializeTag( ) ;
+		}
+		#endregion Public Properties
+
+		#region ToString
+
+		/// <summary>
+		/// Returns a string representation of the object.
+		/// </summary>
+		/// <returns>String representation of the object.</returns>
+		public override string ToString() 
+		{
+			string key = this.Key;
+
+			// Only a set that belongs to its tree's collection reports its key. A detached set
+			// returns an empty string.
+			if ( null != this.ParentColumnSetsCollection && 
+				this.ParentColumnSetsCollection.IndexOf( this ) >= 0 )
+			{
+				return String.Format( "Key: \"{0}\"", key );
+			}
+			return "";
+		}
+		#endregion ToString
+
+		#region FromDataSource
+
+		/// <summary>
+		/// Static method that generates an UltraTreeColumnSet based on the includes data source.
+		/// </summary>
+		/// <param name="dataSource">Object that represents an array or collection of records that can be bound to
+		/// and used by a component to display data.</param>
+		/// <returns>An UltraTreeColumnSet that represents the structure of the DataSource.</returns>
+		public static UltraTreeColumnSet FromDataSource( object dataSource )
+		{
+			return FromDataSource( dataSource, null );
+		}
+
+		/// <summary>
+		/// Static method that generates an UltraTreeColumnSet based on the includes data source and data member.
+		/// </summary>
+		/// <param name="dataSource">Object that represents an array or collection of records that can be bound to
+		/// and used by a component to display data.</param>
+		/// <param name="dataMember">The bindable list within the data source from which the component will
+		/// display the column structure. Can be empty string or null.</param>
+		/// <returns>An UltraTreeColumnSet that represents the structure of the DataSource.</returns>
+
+		public static UltraTreeColumnSet FromDataSource( object dataSource, string dataMember )
+		{
+            // A new BindingContext is used, so the column structure is read without affecting any
+            // currency manager the caller already holds.
+            BindingContext bc = new BindingContext();
+
+            BindingManagerBase bmb	= bc[ dataSource, dataMember ];
+
+			PropertyDescriptorCollection props =
+                bmb.GetItemProperties( );
+
+			// Columns come only from the item properties of the bound list. No data rows are read.
+			return TreeUtils.GenerateColumnSet( props );
+		}
+		#endregion FromDataSource
+
+		#region Base Class Overrides
+
+        internal void InitControl(UltraTree owningControl)
+        {
+            this.owningControl = owningControl;
+        }
+
+		/// <summary>
+		/// Called when object's property changes.
+		/// </summary>
+		/// <param name="propChange">Provides information about the property change</param>
+		protected override void OnSubObjectPropChanged(PropChangeInfo propChange)
+		{
+			// Zero means no mapped property. Changes that are neither a root appearance nor a
+			// PropertyIds value therefore stay Uninitialized and are not re-raised.
+			PropertyIds  propId = 0;
+
+			#region Translate Source Into PropertyId
+
+			//CR 1999 
+			//Translating the Source into a local variable and assigning it to the propid value.
+			//
+			if ( propChange.Source is AppearanceBase &&
+				this.HasCellAppearance &&
+				propChange.Source == this.cellAppearanceHolder.RootAppearance )
+			{
+				propId = PropertyIds.CellAppearance;
+			}
+			else if ( propChange.Source is AppearanceBase &&
+				this.HasColumnHeaderAppearance &&
+				propChange.Source == this.columnHeaderAppearanceHolder.RootAppearance )
+			{
+				propId = PropertyIds.ColumnHeaderAppearance;
+			}
+			else
+			{
+				if (propChange.PropId is PropertyIds)
+					propId = (PropertyIds)propChange.PropId;
+			}
+				
+			#endregion // Translate Source Into PropertyId
+            
+			#region Dirty visibleColumnsVersion, listColumnsVersion and VisibleColumns as needed and/or notify column changes
+
+			// Get the first (bottom up) prop change in the chain
+			// because deeper changes most likely triggered changes above
+			// it.
+			//
+			PropChangeInfo triggerPropChange = propChange.FindTrigger( null );
+			
+			if ( triggerPropChange.PropId is PropertyIds )
+			{
+				PropertyIds triggerPropId = (PropertyIds)triggerPropChange.PropId;
+				switch ( triggerPropId )
+				{
+					case PropertyIds.Visible:
+					case PropertyIds.IsChaptered:
+					case PropertyIds.Columns:
+						this.BumpListColumnsVersion( );
+						break;
+				}
+			}
+			// The top-level id decides the visible-columns version. Origin changes reorder columns
+			// without changing the list, so only this version moves.
+			switch ( propId )
+			{
+				case PropertyIds.Visible:
+				case PropertyIds.OriginX:
+				case PropertyIds.OriginY:
+				case PropertyIds.Columns:
+					this.BumpVisibleColumnsVersion( );
+					break;
+			}
+			#endregion Dirty visibleColumnsVersion, listColumnsVersion and VisibleColumns as needed and/or notify column changes
+
+			
+			// Unmapped changes still reach the base handler, but this object does not raise its
+			// own notification for them.
+			if ( PropertyIds.Uninitialized != propId )
+				this.NotifyPropChange( (System.Enum) propId, propChange );
+
+			base.OnSubObjectPropChanged (propChange);
+		}
+
+		/// <summary>
+		/// Called when the object is disposed of.
+		/// </summary>
+		protected override void OnDispose()
+		{
+			if ( null != this.cellAppearanceHolder )
+			{
+				this.cellAppearanceHolder.SubObjectPropChanged -= this.SubObjectPropChangeHandler;
+				this.cellAppearanceHolder = null;
+			}
+
+			if ( null != this.columnHeaderAppearanceHolder )
+			{
+				this.columnHeaderAppearanceHolder.SubObjectPropChanged -= this.SubObjectPropChangeHandler;
+				this.columnHeaderAppearanceHolder = null;
+			}
+
+			// The columns themselves are not cleared or disposed here; only this set's
+			// subscription is removed.
+			if ( null != this.columns )
+			{
+				this.columns.SubObjectPropChanged -= this.SubObjectPropChangeHandler;
+				this.columns = null;
+			}
+
+			if ( null != this.sortedColumns )
+			{
+				this.sortedColumns.SubObjectPropChanged -= this.SubObjectPropChangeHandler;
+				this.sortedColumns = null;
+			}
+		}
+		#endregion Base Class Overrides
+
+		#region Other functions
+
+		internal bool CanMergeAdjacentBorders( UIElementBorderStyle borderStyle1,
+			UIElementBorderStyle borderStyle2 )
+		{
+			// Both styles must be mergeable. Equal styles skip the second check, so they only need
+			// the first.
+			bool canMerge = this.CanMergeAdjacentBorders( borderStyle1 );
+			if ( !canMerge )
+				return false;
+			
+			if ( borderStyle1 == borderStyle2 )
+				return true;
+
+			return this.CanMergeAdjacentBorders( borderStyle2 );
+		}
+
+		internal bool CanMergeAdjacentBorders( UIElementBorderStyle borderStyle )
+		{
+			UltraTree tree = this.Control;
+			// With no owning tree, non-flat mode is assumed, so inset and raised borders do not
+			// merge.
+			bool flatMode = null != tree ? tree.FlatMode : false;
+
+			switch ( borderStyle )
+			{
+				case UIElementBorderStyle.Solid :
+					return true;
+				case UIElementBorderStyle.Inset :
+				case UIElementBorderStyle.Raised :
+				case UIElementBorderStyle.InsetSoft :
+				case UIElementBorderStyle.RaisedSoft :
+					// Non-flat borders (parctically only) fill the entire border
+					// of a given element. This means, if there are two elements with
+					// non-flat borders side by side, there will be a gap in between them
+					// where the parent's border is shown through. So in flat mode these
+					// can be merged and there won't be any gaping problems.
+					//
+					return flatMode;
+				case UIElementBorderStyle.Default :
+				case UIElementBorderStyle.Dotted :
+				case UIElementBorderStyle.Dashed :
+					return true;
+			}
+
+			// Any style not listed above, including None, never merges.
+			return false;
+		}
+
+		internal void Sort( UltraTreeNodeColumn column, SortType sortType,
+			UltraTree treeControl, bool clearExisting )
+		{
+			// Passing the current count appends the column as the last sort key, unless
+			// clearExisting forces index 0.
+			this.Sort( column, sortType, this.SortedColumns.Count, treeControl, clearExisting );
+		}
+
+		internal void Sort( UltraTreeNodeColumn column, SortType sortType,
+			int index, UltraTree treeControl, bool clearExisting )
+		{
+			// Without a tree control, no events can be raised and no nodes can be re-sorted, so
+			// the call does nothing.
+			if ( null == treeControl )
+				return;
+			
+			// Clearing always places the new column first, whatever index was passed.
+			if ( clearExisting )
+				index = 0;
+
+			// Prepare a new sorted columns collection.
+			// Clone the existing collection and reiniitalize it with clone's contents
+			// if needed later on
+			//
+			SortedColumnsCollection newSortedCols = this.SortedColumns.Clone();
+
+			// Record the existing columns' sort types.
+			//
+			Hashtable origSortStates = new Hashtable( newSortedCols.Count );
+			int i;
+			for ( i = 0; i < newSortedCols.Count; i++ )
+			{
+				origSortStates.Add( newSortedCols[i], newSortedCols[i].SortType );
+			}
+
+			// See if we need to clear out the old sorted columns.
+			//
+			if ( clearExisting )
+			{
+				for ( i = 0; i < newSortedCols.Count; i++ )
+				{
+					UltraTreeNodeColumn sortedCol = newSortedCols[i];
+
+					// Reset the sort type of the existing cloned columns.
+					//
+					if ( sortedCol.ClonedFromColumn != column )
+						sortedCol.SetSortType( SortType.None, true );
+				}
+
+				// Clear out the sorted columns collection.
+				//
+				newSortedCols.Clear();
+			}
+			else
+			{
+				// Find the existing clone of the column in the newSortedCols
+				// and remove it.
+				//
+				UltraTreeNodeColumn removeColumn = null;
+				for ( int j = 0; j < newSortedCols.Count; j++ )
+				{
+					if ( newSortedCols[j].ClonedFromColumn == column )
+					{
+						removeColumn = newSortedCols[j];
+						break;
+					}
+				}
+				if ( null != removeColumn )
+					newSortedCols.Remove( removeColumn );
+			}
+
+			// Clone the passed in column and set the sort type on it.
+			//
+			UltraTreeNodeColumn copyColumn = column.Clone();
+			copyColumn.SetSortType( sortType, false );
+
+			// Copy the existing sorted columns into the collection after adjusting
+			// the insertion index if needed and add the new sorted column at the
+			// apropriate index.
+			//
+			index = Math.Min( index, newSortedCols.Count );
+			
+			newSortedCols.InsertHelper( index, copyColumn, false );
+			
+			// Fire the BeforeSortChange event on the UltraTree which gives user a chance
+			// to cancel the sort operation and specifiy their own rules for sort
+			// operation.
+			//
+			BeforeSortChangeEventArgs e = new BeforeSortChangeEventArgs( newSortedCols );
+			treeControl.FireEvent( TreeEventIds.BeforeSortChange, e );
+
+			if ( !e.Cancel )
+			{
+				// If the clearEXisting passed in is true, then reset the SortType settings on
+				// the columns in the original sortedColumns collection.
+				//
+				if ( clearExisting )
+				{
+					for ( i = 0; i < this.SortedColumns.Count; i++ )
+					{
+						UltraTreeNodeColumn sortedCol = this.SortedColumns[i];
+
+						// Reset the sort type of the original columns.
+						//
+						if ( sortedCol != column )
+						{
+							this.SortedColumns[i].SetSortType( SortType.None, true );
+						}
+					}
+				}
+
+				// Use the InitializeFrom Method which will destroy the current
+				// interior list and build it from the provided collection.
+				//
+				this.SortedColumns.InitializeFrom( newSortedCols );
+        
+				// Dirty the sort version of all the node collections that are 
+				// associated with this column set.
+				//
+				ArrayList nodeCollections = new ArrayList(50);
+				// Every node collection that uses this set has its sort version dirtied, so those
+				// collections re-sort the next time they are accessed.
+				treeControl.GetAssociatedNodesCollections( ref nodeCollections, null, this, true );
+				for ( i = 0; i < nodeCollections.Count; i++ )
+				{
+					TreeNodesCollection nodesColl = nodeCollections[ i ] as TreeNodesCollection;
+					nodesColl.DirtyColumnSortVersion();
+				}
+
+				// Fire the AfterSortChange event.
+				//
+				treeControl.FireEvent( TreeEventIds.AfterSortChange, new AfterSortChangeEventArgs( newSortedCols ) );
+			}
+			else
+			{
+				// Since the operation was cancelled, restore the sort type values of
+				// the clones with their original state.
+				//
+				newSortedCols = this.SortedColumns;
+				for ( i = 0; i < newSortedCols.Count; i++ )
+				{
+					UltraTreeNodeColumn sortedCol = newSortedCols[i];
+					if ( origSortStates.ContainsKey( sortedCol ) )
+						sortedCol.SetSortType( (SortType)origSortStates[ newSortedCols[i] ], false );
+				}
+			}
+		}
+        #endregion Other functions
+
+		#region ISerializable implementation
+
+		#region GetObjectData
+
+		void ISerializable.GetObjectData( 
+			SerializationInfo info, 
+			StreamingContext context)
+		{
+			if ( this.ShouldSerializeAllowCellSizing( ) )
+				Utils.SerializeProperty( info, "AllowCellSizing", this.AllowCellSizing );
+
+			if ( this.ShouldSerializeAllowCellSpanSizing( ) )
+				Utils.SerializeProperty( info, "AllowCellSpanSizing", this.AllowCellSpanSizing );
+
+			if ( this.ShouldSerializeAllowColMoving( ) )
+				Utils.SerializeProperty( info, "AllowColMoving", this.AllowColMoving );
+
+			if ( this.ShouldSerializeAllowLabelSizing( ) )
+				Utils.SerializeProperty( info, "AllowLabelSizing", this.AllowLabelSizing );
+
+			if ( this.ShouldSerializeAllowLabelSpanSizing( ) )
+				Utils.SerializeProperty( info, "AllowLabelSpanSizing", this.AllowLabelSpanSizing );
+
+			if ( this.ShouldSerializeAllowSorting( ) )
+				Utils.SerializeProperty( info, "AllowSorting", this.AllowSorting );
+
+			if ( this.ShouldSerializeBorderStyleCell( ) )
+				Utils.SerializeProperty( info, "BorderStyleCell", this.borderStyleCell );
+
+			if ( this.ShouldSerializeBorderStyleColumnHeader( ) )
+				Utils.SerializeProperty( info, "BorderStyleColumnHeader", this.borderStyleColumnHeader );
+
+			// The holder is serialized, not the appearance, so a reference into the control's
+			// Appearances collection can be restored.
+			if ( this.ShouldSerializeCellAppearance( ) )
+				Utils.SerializeProperty( info, "CellAppearance", (object)this.cellAppearanceHolder );
+
+			if ( this.ShouldSerializeCellWrapText( ) )
+				Utils.SerializeProperty( info, "CellWrapText", this.CellWrapText );
+
+			if ( this.ShouldSerializeColumnAutoSizeMode() )
+				Utils.SerializeProperty( info, "ColumnAutoSizeMode", this.columnAutoSizeMode );
+
+			if ( this.ShouldSerializeColumnHeaderAppearance( ) )
+				Utils.SerializeProperty( info, "ColumnHeaderAppearance", (object)this.columnHeaderAppearanceHolder );
+
+			if ( this.ShouldSerializeColumnHeaderImageSize( ) )
+				Utils.SerializeProperty( info, "ColumnHeaderImageSize", this.columnHeaderImageSize );
+
+			if ( this.ShouldSerializeColumns( ) )
+				Utils.SerializeProperty( info, "Columns", this.Columns );
+
+			if ( this.ShouldSerializeHeaderStyle( ) )
+				Utils.SerializeProperty( info, "HeaderStyle", this.HeaderStyle );
+
+			if ( this.ShouldSerializeKey( ) )
+				Utils.SerializeProperty( info, "Key", this.Key );
+
+			if ( this.ShouldSerializeLabelPosition( ) )
+				Utils.SerializeProperty( info, "LabelPosition", this.LabelPosition );
+
+			if ( this.ShouldSerializeLabelStyle( ) )
+				Utils.SerializeProperty( info, "LabelStyle", this.LabelStyle );
+
+			// The getter runs here, which also resolves a pending NodeTextColumnIndex before it is
+			// written.
+			if ( this.ShouldSerializeNodeTextColumn( ) ) 
+				Utils.SerializeProperty( info, "NodeTextColumn", this.NodeTextColumn );
+
+			if ( this.ShouldSerializeNullText( ) )
+				Utils.SerializeProperty( info, "NullText", this.NullText );
+
+			if ( this.ShouldSerializeShowSortIndicators( ) )
+				Utils.SerializeProperty( info, "ShowSortIndicators", this.ShowSortIndicators );
+
+			if ( this.ShouldSerializeSortedColumns( ) )
+				Utils.SerializeProperty( info, "SortedColumns", this.SortedColumns );
+
+			if ( this.ShouldSerializeIsAutoGenerated( ) )
+				Utils.SerializeProperty( info, "IsAutoGenerated", this.IsAutoGenerated );
+
+			if ( this.ShouldSerializeTag( ) )
+				this.SerializeTag( info, "Tag" );
+
+			// The virtual overload lets derived classes append their own entries after all of the
+			// base members.
+			this.GetObjectData( info, context );
+		}
+	
+		#endregion GetObjectData
+		
+		#region Constructor
+
+		/// <summary>
+		/// Constructor used for deserialization
+		/// </summary>
+		/// <param name="info"></param>
+		/// <param name="context"></param>
+		protected UltraTreeColumnSet( SerializationInfo info, StreamingContext context ) 
+		{
+			this.DeserializationConstructorHelper( info, context );
+		}
+
+		internal void DeserializationConstructorHelper( SerializationInfo info, StreamingContext context )
+		{
+            #region SetupLookUpTable
+            // Create the hashtable
+            //
+            if ( null == UltraTreeColumnSet.s_DeserializationLookupTable )
+            {
+                Hashtable table = new Hashtable( 50, .50f );
+                table.Add( "AllowCellSizing", 0 );
+                table.Add( "AllowCellSpanSizing", 1 );
+                table.Add( "AllowColMoving", 2 );
+                table.Add( "AllowLabelSizing", 3 );
+                table.Add( "AllowLabelSpanSizing", 4 );
+                table.Add( "AllowSorting", 5 );
+                table.Add( "BorderStyleCell", 6 );
+                table.Add( "BorderStyleColumnHeader", 7 );
+                table.Add( "CellAppearance", 8 );
+                table.Add( "CellWrapText", 9 );
+                table.Add( "ColumnAutoSizeMode", 10 );
+                table.Add( "ColumnHeaderAppearance", 11 );
+                table.Add( "ColumnHeaderImageSize", 12 );
+                table.Add( "Columns", 13 );
+                table.Add( "HeaderStyle", 14 );
+                table.Add( "Key", 15 );
+                table.Add( "LabelPosition", 16 );
+                table.Add( "LabelStyle", 17 );
+                table.Add( "NodeTextColumn", 18 );
+                table.Add( "NullText", 19 );
+                table.Add( "ShowSortIndicators", 20 );
+                table.Add( "SortedColumns", 21 );
+                table.Add( "IsAutoGenerated", 22 );
+                table.Add( "Tag", 23 );
+
+
+                UltraTreeColumnSet.s_DeserializationLookupTable = table;
+            }
+            #endregion // SetupLookUpTable
+			
+			// Reset runs before any entry is read, so every member missing from the stream keeps
+			// its default. Because of this, each case only has to assign what it finds.
+			this.Reset();
+
+			// Attempt to deserialize each member variable
+			// Items not found shall be given default values
+			//
+			SerializationInfoEnumerator enumerator = info.GetEnumerator();			
+			
+			while ( enumerator.MoveNext() )
+			{
+				SerializationEntry entry = enumerator.Current;
+
+				if ( null != entry.Name )
+				{
+                    // A Hashtable indexer returns null for an unknown key, so entries written by
+                    // other code are skipped silently.
+                    object oLookupIndex = UltraTreeColumnSet.s_DeserializationLookupTable[ entry.Name ]; 
+                    if ( null != oLookupIndex ) 
+                    { 
+                        switch ( (int) oLookupIndex ) 
+                        {
+                    #region Switch
+                            case 0: // AllowCellSizing
+                                this.allowCellSizing = (LayoutSizing)Utils.DeserializeProperty( entry, typeof( LayoutSizing ), this.allowCellSizing ); 
+                                break;
+                            case 1: // AllowCellSpanSizing
+                                this.allowCellSpanSizing = (GridBagLayoutAllowSpanSizing)Utils.DeserializeProperty( entry, typeof( GridBagLayoutAllowSpanSizing ), this.allowCellSpanSizing ); 
+                                break;
+                            case 2: // AllowColMoving
+                                this.allowColMoving = (GridBagLayoutAllowMoving)Utils.DeserializeProperty( entry, typeof( GridBagLayoutAllowMoving ), this.allowColMoving ); 
+                                break;
+                            case 3: // AllowLabelSizing
+                                this.allowLabelSizing = (LayoutSizing)Utils.DeserializeProperty( entry, typeof( LayoutSizing ), this.allowLabelSizing ); 
+                                break;
+                            case 4: // AllowLabelSpanSizing
+                                this.allowLabelSpanSizing = (GridBagLayoutAllowSpanSizing)Utils.DeserializeProperty( entry, typeof( GridBagLayoutAllowSpanSizing ), this.allowLabelSpanSizing ); 
+                                break;
+                            case 5: // AllowSorting
+                                this.allowSorting = (DefaultableBoolean)Utils.DeserializeProperty( entry, typeof( DefaultableBoolean ), this.allowSorting ); 
+                                break;
+                            case 6: // BorderStyleCell
+                                this.borderStyleCell = (UIElementBorderStyle)Utils.DeserializeProperty( entry, typeof( UIElementBorderStyle ), this.borderStyleCell ); 
+                                break;
+                            case 7: // BorderStyleColumnHeader
+                                this.borderStyleColumnHeader = (UIElementBorderStyle)Utils.DeserializeProperty( entry, typeof( UIElementBorderStyle ), this.borderStyleColumnHeader ); 
+                                break;
+                            case 8: // CellAppearance
+                                // The holder is replaced wholesale, and its SubObjectPropChanged
+                                // handler is not hooked here. OnDeserialization attaches it once
+                                // the object graph is complete.
+                                this.cellAppearanceHolder = (AppearanceHolder)Utils.DeserializeProperty( entry, typeof( AppearanceHolder ), null ); 
+                                break;
+                            case 9: // CellWrapText
+                                this.cellWrapText = (DefaultableBoolean)Utils.DeserializeProperty( entry, typeof( DefaultableBoolean ), this.cellWrapText ); 
+                                break;
+                            case 10: // ColumnAutoSizeMode
+                                this.columnAutoSizeMode = (ColumnAutoSizeMode)Utils.DeserializeProperty( entry, typeof( ColumnAutoSizeMode ), this.columnAutoSizeMode ); 
+                                break;
+                            case 11: // ColumnHeaderAppearance
+                                this.columnHeaderAppearanceHolder = (AppearanceHolder)Utils.DeserializeProperty( entry, typeof( AppearanceHolder ), null ); 
+                                break;
+                            case 12: // ColumnHeaderImageSize
+                                this.columnHeaderImageSize = (Size)Utils.DeserializeProperty( entry, typeof( Size ), this.columnHeaderImageSize ); 
+                                break;
+                            case 13: // Columns
+                                this.columns = (TreeColumnsCollection)Utils.DeserializeProperty( entry, typeof( TreeColumnsCollection ), this.columns ); 
+                                break;
+                            case 14: // HeaderStyle
+                                // HeaderStyle falls back to HeaderStyle.Default rather than the
+                                // current field value, unlike its neighbours. The two are equal
+                                // here because Reset has already run.
+                                this.headerStyle = (HeaderStyle)Utils.DeserializeProperty( entry, typeof( HeaderStyle ), HeaderStyle.Default ); 
+                                break;
+                            case 15: // Key
+                                this.Key = (string)Utils.DeserializeProperty( entry, typeof( string ), string.Empty ); 
+                                break;
+                            case 16: // LabelPosition
+                                this.labelPosition = (NodeLayoutLabelPosition)Utils.DeserializeProperty( entry, typeof( NodeLayoutLabelPosition ), this.labelPosition ); 
+                                break;
+                            case 17: // LabelStyle
+                                this.labelStyle = (NodeLayoutLabelStyle)Utils.DeserializeProperty( entry, typeof( NodeLayoutLabelStyle ), this.labelStyle ); 
+                                break;
+                            case 18: // NodeTextColumn
+                                // Only the column reference is restored. Its membership in this
+                                // set's Columns collection is not checked, as the NodeTextColumn
+                                // setter would do.
+                                this.nodeTextColumn = (UltraTreeNodeColumn)Utils.DeserializeProperty( entry, typeof( UltraTreeNodeColumn ), this.nodeTextColumn ); 
+                                break;
+                            case 19: // NullText
+                                this.nullText = (string)Utils.DeserializeProperty( entry, typeof( string ), this.nullText ); 
+                                break;
+                            case 20: // ShowSortIndicators
+                                this.showSortIndicators = (DefaultableBoolean)Utils.DeserializeProperty( entry, typeof( DefaultableBoolean ), this.showSortIndicators ); 
+                                break;
+                            case 21: // SortedColumns
+                                this.sortedColumns = (SortedColumnsCollection)Utils.DeserializeProperty( entry, typeof( SortedColumnsCollection ), this.sortedColumns ); 
+                                break;
+                            case 22: // IsAutoGenerated
+                                this.isAutoGenerated = (bool)Utils.DeserializeProperty( entry, typeof( bool ), this.isAutoGenerated ); 
+                                break;
+                            case 23: // Tag
+                                // Tag is read back through the base helper by name. The entry
+                                // value itself is never used.
+                                this.DeserializeTag( info, "Tag" );
+                                break;
+                    #endregion Switch
+                        }
+                    }
+				}
+			}
+		}
+		#endregion Constructor
+
+		#region GetObjectData	
+
+		/// <summary>
+		/// Method that needs to be implemsented by derived classes to serialize new members
+		/// </summary>
+		/// <param name="info"></param>
+		/// <param name="context"></param>
+		protected virtual void GetObjectData(  SerializationInfo info,
+			StreamingContext context ) 
+		{
+				
+		}
+		#endregion GetObjectData	
+
+		#endregion ISerializable implementation
+
+		#region IDeserializationCallback
+
+		void IDeserializationCallback.OnDeserialization(object sender)
+		{
+			if ( null != this.cellAppearanceHolder )
+			{
+				this.cellAppearanceHolder.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+			}
+
+			if ( null != this.columnHeaderAppearanceHolder )
+			{
+				this.columnHeaderAppearanceHolder.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+			}
+
+			// Deserialized collections do not yet know their owner. InitColumnSet rebinds them to
+			// this set before change events are hooked.
+			if ( null != this.columns )
+			{
+				this.columns.InitColumnSet( this );
+
+				this.columns.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+			}
+
+			if ( null != this.sortedColumns )
+			{
+				this.sortedColumns.InitColumnSet( this );
+				this.sortedColumns.SubObjectPropChanged += this.SubObjectPropChangeHandler;
+			}
+
+			// Derived classes get their hook only after every sub-object has been rewired.
+			this.OnDeserialization();
+		}
+
+		/// <summary>
+		/// Called after deserialization is complete
+		/// </summary>
+		protected virtual void OnDeserialization()
+		{
+		}
+
+
+		#endregion // IDeserializationCallback
+
+		#region UltraTreeColumnSetTypeConverter class
+
+        /// <summary>
+        /// Converts an UltraTreeColumnSet to another a type.
+        /// </summary>
+        public sealed class UltraTreeColumnSetTypeConverter : ExpandableObjectConverter
+        {
+
+            /// <summary>
+            /// Converts an UltraTreeColumnSet to another a type.
+            /// </summary>
+            /// <param name="context"> This parameter is not used. </param>
+            /// <param name="destinationType"> The type to convert the column set
+            /// to. </param>
+            public override bool CanConvertTo( ITypeDescriptorContext context,
+                Type destinationType )
+            {
+                if ( destinationType ==
+                    typeof( System.ComponentModel.Design.Serialization.InstanceDescriptor ) )
+                    return true;
+
+                return base.CanConvertTo( context, destinationType );
+            }
+
+            /// <summary>
+            /// Converts an UltraTreeColumnSet to another a type.
+            /// </summary>
+            /// <param name="context"> This parameter is not used. </param>
+            /// <param name="culture"> This paramter is not used. </param>
+            /// <param name="value"> This parameter is not used. </param>
+            /// <param name="destinationType"> The type to convert the column set
+            /// to. </param>
+            public override object ConvertTo( ITypeDescriptorContext context,
+                CultureInfo culture,
+                object value,
+                Type destinationType )
+            {
+                if ( destinationType == null )
+                {
+                    throw new ArgumentNullException( SR.GetString( "LE_ArgumentNullException_17" ) );
+                }
+
+                if ( ( destinationType == typeof( System.ComponentModel.Design.Serialization.InstanceDescriptor ) )
+                    && value is UltraTreeColumnSet )
+                {
+                    // The runtime type is used, so a derived column set is recreated through its
+                    // own parameterless constructor.
+                    Type type = value.GetType( );
+                    ConstructorInfo info;
+            
+                    info = type.GetConstructor( new Type[] {} ); 
+
+                    // A type without a public parameterless constructor falls through to the base
+                    // conversion.
+                    if ( info != null ) 
+                    { 
+                        return new System.ComponentModel.Design.Serialization.InstanceDescriptor( info, 
+                            (ICollection)new object[]{}, false );
+                    }
+                }
+
+                return base.ConvertTo( context, culture, value, destinationType ); 
+            }
+        }
+
+		#endregion // UltraTreeColumnSetTypeConverter class
+	}
+}

@@ -1,3 +1,4 @@
+using SubObjectPropChangeEventHandler = Infragistics.Shared.PropChangeEventHandler;
 using System;
 using System.Windows.Forms;
 using System.Drawing;

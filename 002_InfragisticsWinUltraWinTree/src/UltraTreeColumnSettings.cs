@@ -1820,9 +1820,12 @@ namespace Infragistics.Win.UltraWinTree
 				 Infragistics.Shared.Serialization.Utils.SerializeProperty( info, "NullText", this.NullText );
       
 			// The root set is written whole only when it is not a member of ColumnSets. A member
-			// root is omitted here, and this method does not write RootColumnSetIndex.
+			// root is written as its RootColumnSetIndex.
 			if(this.ShouldSerializeRootColumnSet())
 				 Infragistics.Shared.Serialization.Utils.SerializeProperty( info, "RootColumnSet", this.RootColumnSet );
+
+			if(this.ShouldSerializeRootColumnSetIndex())
+				 Infragistics.Shared.Serialization.Utils.SerializeProperty( info, "RootColumnSetIndex", this.RootColumnSetIndex );
       
 			  if(this.ShouldSerializeShowBandNodes())
 				 Infragistics.Shared.Serialization.Utils.SerializeProperty( info, "ShowBandNodes", this.ShowBandNodes );
@@ -1978,6 +1981,9 @@ namespace Infragistics.Win.UltraWinTree
 					// deserialization completes. The control is given through the RootColumnSet
 					// getter.
 					this.rootColumnSet = (UltraTreeColumnSet)Infragistics.Shared.Serialization.Utils.DeserializeProperty( entry, typeof(UltraTreeColumnSet), this.rootColumnSet );
+					break;
+				case "RootColumnSetIndex":
+					this.rootColumnSetIndex = (int)Infragistics.Shared.Serialization.Utils.DeserializeProperty( entry, typeof(int), this.rootColumnSetIndex );
 					break;
 				case "ShowBandNodes":
 					this.showBandNodes = (ShowBandNodes)Infragistics.Shared.Serialization.Utils.DeserializeProperty( entry, typeof(ShowBandNodes), this.showBandNodes);

@@ -374,6 +374,7 @@ namespace TreeTests
 			Assert.Equal( "settings tag", copy.Tag );
 			Assert.Equal( 2, copy.ColumnSets.Count );
 			UltraTreeColumnSet a2 = copy.ColumnSets[ 0 ];
+			Assert.Same( copy.ColumnSets[ 1 ], copy.RootColumnSet );
 			Assert.Equal( "A", a2.Key );
 			Assert.Equal( GridBagLayoutAllowMoving.AllowAll, a2.AllowColMoving );
 			UltraTreeNodeColumn name2 = a2.Columns[ 0 ], kids2 = a2.Columns[ 1 ];

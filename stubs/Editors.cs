@@ -19,6 +19,9 @@ namespace Infragistics.Win
 
 		public abstract bool IsEnabled( object ownerContext );
 
+		// Stores a value the editor changed.
+		public abstract void SetValue( object ownerContext, object value );
+
 		public virtual void ResolveAppearance( object ownerContext, ref AppearanceData appData, ref AppearancePropFlags requestedProps )
 		{
 		}
@@ -101,6 +104,12 @@ namespace Infragistics.Win
 			this.owner.OnEditorMouseDown( this, new EmbeddableMouseDownEventArgs( e ) );
 			return false;
 		}
+
+		// A click on an element in edit mode goes to its editor.
+		protected override bool OnMouseUp( MouseEventArgs e )
+		{
+			return this.isInEditMode && this.editor.OnEditElementClick( this );
+		}
 	}
 
 	#endregion EmbeddableUIElementBase
@@ -131,6 +140,12 @@ namespace Infragistics.Win
 		public virtual void EnterEditMode( EmbeddableUIElementBase element )
 		{
 			element.isInEditMode = true;
+		}
+
+		// Returns True when the editor acted on the click.
+		protected internal virtual bool OnEditElementClick( EmbeddableUIElementBase element )
+		{
+			return false;
 		}
 
 		protected internal abstract void DrawValue( EmbeddableUIElementBase element, ref UIElementDrawParams drawParams );
@@ -172,6 +187,14 @@ namespace Infragistics.Win
 	public class CheckEditor : EmbeddableEditorBase
 	{
 		private const int BoxSize = 13;
+
+		// Toggles the value (anything other than True becomes True) and stores it.
+		protected internal override bool OnEditElementClick( EmbeddableUIElementBase element )
+		{
+			object value = element.Value;
+			element.Owner.SetValue( element.OwnerContext, !( value is bool && (bool)value ) );
+			return true;
+		}
 
 		protected internal override void DrawValue( EmbeddableUIElementBase element, ref UIElementDrawParams drawParams )
 		{

@@ -484,6 +484,17 @@ namespace Infragistics.Win
 				if ( child.disposed || !child.Contains( point, false ) )
 					continue;
 
+				// An element that clips itself to its region is not hit where the region
+				// leaves the point out, as it is not drawn there.
+				if ( child.ClipSelf )
+				{
+					using ( Region region = child.Region )
+					{
+						if ( null != region && !region.IsVisible( point ) )
+							continue;
+					}
+				}
+
 				UIElement found = child.ElementFromPoint( point, inputType );
 				if ( null != found )
 					return found;

@@ -127,6 +127,9 @@ Friend Class CellUIElement
 		If column.ShouldCheckForImageCellValue AndAlso TypeOf row.GetCellValue(column) Is Image Then editor = row.Layout.ImageRenderer
 
 		Dim embeddableElem As EmbeddableUIElementBase = editor.GetEmbeddableElement(Me, column.EditorOwnerInfo, Me, False, False, False, False, Me.FindEmbeddableUIElement(False))
+		' The cell in edit mode keeps its editor's element in edit mode through new layouts.
+		Dim cell As UltraGridCell = row.GetCellIfAllocated(column)
+		If cell IsNot Nothing AndAlso cell.IsInEditMode AndAlso Not embeddableElem.IsInEditMode Then editor.EnterEditMode(embeddableElem)
 		embeddableElem.Rect = Me.RectInsideBorders
 		Me.ChildElements.Clear()
 		Me.ChildElements.Add(embeddableElem)
@@ -149,12 +152,12 @@ Friend Class CellUIElement
 	#End Region 'Drawing
 End Class
 
-' A column's header: its key, framed in the cells' border style.
+' A column's header: its key. A mouse down on it may start a drag of the header.
 Friend Class ColumnHeaderUIElement
-	Inherits UIElement
+	Inherits HeaderUIElementBase
 
 	Friend Sub New(ByVal parent As UIElement, ByVal header As ColumnHeader)
-		MyBase.New(parent)
+		MyBase.New(parent, header.Column.Band)
 		Me.PrimaryContext = header
 	End Sub
 
@@ -164,25 +167,14 @@ Friend Class ColumnHeaderUIElement
 		End Get
 	End Property
 
-	Public Overrides ReadOnly Property BorderStyle As UIElementBorderStyle
+	Protected Overrides ReadOnly Property Caption As String
 		Get
-			Return Me.Header.Column.Band.BorderStyleCellResolved
+			Return Me.Header.Column.Key
 		End Get
 	End Property
 
-	Protected Overrides Sub InitAppearance(ByRef appData As AppearanceData, ByRef requestedProps As AppearancePropFlags)
-		appData.BackColor = SystemColors.Control
-		appData.ForeColor = SystemColors.ControlText
-		appData.BorderColor = SystemColors.ControlDark
-	End Sub
-
-	Protected Overrides Sub DrawForeground(ByRef drawParams As UIElementDrawParams)
-		Dim r As Rectangle = Me.RectInsideBorders
-		r.Inflate(-2, 0)
-		Using brush As New SolidBrush(drawParams.AppearanceData.ForeColor), format As New StringFormat(StringFormatFlags.NoWrap)
-			format.LineAlignment = StringAlignment.Center
-			format.Trimming = StringTrimming.EllipsisCharacter
-			drawParams.Graphics.DrawString(Me.Header.Column.Key, Me.Header.Column.Band.Layout.Grid.Font, brush, r, format)
-		End Using
-	End Sub
+	Protected Overrides Function OnMouseDown(ByVal e As MouseEventArgs) As Boolean
+		DirectCast(Me.Parent, DataAreaUIElement).BeginHeaderDrag(Me.Header, e.Location)
+		Return True
+	End Function
 End Class

@@ -30,26 +30,58 @@ Friend Class DataAreaUIElement
 		Me.CreateMergedCellElements(band, rowElements)
 	End Sub
 
-	' Places the header line, then the rows from the first visible one down to the bottom.
-	' Adjacent rows share their border line when the cell borders merge. Returns the row
-	' elements from top to bottom.
+	' Places the headers, then the rows from the first visible one down to the bottom.
+	' Adjacent rows and header lines share their border line when the cell borders merge.
+	' With groups, the group headers come first, and under each one the group's LevelCount
+	' lines of column headers, a level without columns getting an empty header. Returns the
+	' row elements from top to bottom.
 	Private Function PositionHeadersAndRows(ByVal band As UltraGridBand) As ArrayList
 		Dim area As Rectangle = Me.Rect
-		Dim rowHeight As Integer = Me._layout.RowHeight
+		Dim lineHeight As Integer = Me._layout.RowHeight
+		Dim rowHeight As Integer = band.GetRowHeight(lineHeight)
 		Dim rowStep As Integer = rowHeight - band.CellBorderOverlap
+		Dim top As Integer = area.Y
+		Dim right As Integer = area.X + 1
 
-		Dim headerRects() As Rectangle = band.GetColumnRects(area.X + 1, area.Y, rowHeight)
+		If band.Groups.Count > 0 Then
+			Dim groupRects() As Rectangle = band.GetGroupRects(area.X + 1, top, lineHeight)
+			Dim levelRects() As Rectangle = band.GetGroupRects(area.X + 1, top + lineHeight - band.CellBorderOverlap, rowHeight)
+			Dim g As Integer = 0
+			For Each group As UltraGridGroup In band.Groups
+				Dim groupElem As New GroupHeaderUIElement(Me, group.Header)
+				groupElem.Rect = groupRects(g)
+				Me.ChildElements.Add(groupElem)
+
+				Dim usedLevels As New List(Of Integer)
+				For Each column As UltraGridColumn In group.Columns
+					usedLevels.Add(column.Level)
+				Next
+				For level As Integer = 0 To band.LevelCount - 1
+					If usedLevels.Contains(level) Then Continue For
+					Dim emptyLevelElem As New EmptyLevelUIElement(Me, group.Header, level)
+					emptyLevelElem.Rect = band.GetLevelRect(levelRects(g), level)
+					Me.ChildElements.Add(emptyLevelElem)
+				Next
+				right = Math.Max(right, groupRects(g).Right)
+				g += 1
+			Next
+			top += lineHeight - band.CellBorderOverlap
+		End If
+
+		Dim headerRects() As Rectangle = band.GetColumnRects(area.X + 1, top, rowHeight)
 		For i As Integer = 0 To band.Columns.Count - 1
+			If headerRects(i).IsEmpty Then Continue For
 			Dim headerElem As New ColumnHeaderUIElement(Me, band.Columns(i).Header)
 			headerElem.Rect = headerRects(i)
 			Me.ChildElements.Add(headerElem)
+			right = Math.Max(right, headerRects(i).Right)
 		Next
 
 		' The row is as wide as its cells plus the row area's border on each side.
-		Dim rowWidth As Integer = If(headerRects.Length = 0, 2, headerRects(headerRects.Length - 1).Right + 1 - area.X)
+		Dim rowWidth As Integer = right + 1 - area.X
 		Dim rowElements As New ArrayList
 		Dim rows As ReadOnlyCollection(Of UltraGridRow) = Me._layout.Grid.Rows
-		Dim y As Integer = area.Y + rowStep
+		Dim y As Integer = top + rowStep
 		Dim index As Integer = Me._layout.Grid.FirstVisibleRowIndex
 		While index < rows.Count AndAlso y < area.Bottom
 			Dim rowElem As New RowUIElement(Me, rows(index))
@@ -67,11 +99,13 @@ Friend Class DataAreaUIElement
 	' height, also where rows of the run are scrolled out of view, and the row elements of
 	' the run in view.
 	Private Sub CreateMergedCellElements(ByVal band As UltraGridBand, ByVal rowElements As ArrayList)
-		Dim rowStep As Integer = Me._layout.RowHeight - band.CellBorderOverlap
+		Dim rowStep As Integer = band.GetRowHeight(Me._layout.RowHeight) - band.CellBorderOverlap
 		Dim mergedElems As New ArrayList
 
 		For Each column As UltraGridColumn In band.Columns
 			If MergedCellStyle.Always <> column.MergedCellStyle Then Continue For
+			' With groups, a column in no group is not shown.
+			If band.Groups.Count > 0 AndAlso column.Group Is Nothing Then Continue For
 
 			Dim mergedElem As MergedCellUIElement = Nothing
 			For Each rowElem As RowUIElement In rowElements

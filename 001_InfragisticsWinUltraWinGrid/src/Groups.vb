@@ -1,15 +1,22 @@
-' The types OrderedDropColumns and OrderedGroupColLevels read. The grid has no groups or
-' header drag yet, so nothing creates a group or a drop location.
+' A band's groups: each shows a header over its columns, which stand on LevelCount lines.
 
-Friend Class UltraGridGroup
+Public Class UltraGridGroup
 	Private _band As UltraGridBand
+	Private _key As String
 	Private _header As GroupHeader
 	Private _columns As New GroupColumnsCollection
 
-	Friend Sub New(ByVal band As UltraGridBand)
+	Friend Sub New(ByVal band As UltraGridBand, ByVal key As String)
 		Me._band = band
+		Me._key = key
 		Me._header = New GroupHeader(Me)
 	End Sub
+
+	Public ReadOnly Property Key As String
+		Get
+			Return Me._key
+		End Get
+	End Property
 
 	Friend ReadOnly Property Band As UltraGridBand
 		Get
@@ -23,8 +30,8 @@ Friend Class UltraGridGroup
 		End Get
 	End Property
 
-	' The group's columns in display order.
-	Friend ReadOnly Property Columns As GroupColumnsCollection
+	' The group's columns in display order: level by level, left to right within a level.
+	Public ReadOnly Property Columns As GroupColumnsCollection
 		Get
 			Return Me._columns
 		End Get
@@ -51,14 +58,61 @@ Friend Class GroupHeader
 	End Property
 End Class
 
-Friend Class GroupColumnsCollection
+Public Class GroupsCollection
 	Inherits ReadOnlyCollectionBase
 
-	Default Friend ReadOnly Property Item(ByVal index As Integer) As UltraGridColumn
+	Private _band As UltraGridBand
+
+	Friend Sub New(ByVal band As UltraGridBand)
+		Me._band = band
+	End Sub
+
+	Default Public ReadOnly Property Item(ByVal key As String) As UltraGridGroup
+		Get
+			For Each group As UltraGridGroup In Me.InnerList
+				If group.Key = key Then Return group
+			Next
+			Throw New ArgumentException("No group has the key " & key & ".", "key")
+		End Get
+	End Property
+
+	Public Function Add(ByVal key As String) As UltraGridGroup
+		Dim group As New UltraGridGroup(Me._band, key)
+		Me.InnerList.Add(group)
+		Me._band.Layout.DirtyDataArea()
+		Return group
+	End Function
+End Class
+
+Public Class GroupColumnsCollection
+	Inherits ReadOnlyCollectionBase
+
+	Default Public ReadOnly Property Item(ByVal index As Integer) As UltraGridColumn
 		Get
 			Return DirectCast(Me.InnerList(index), UltraGridColumn)
 		End Get
 	End Property
+
+	' A column joins at the end of its level, so the columns stay ordered level by level.
+	Friend Sub Add(ByVal column As UltraGridColumn)
+		Dim index As Integer = Me.InnerList.Count
+		While index > 0 AndAlso Me(index - 1).Level > column.Level
+			index -= 1
+		End While
+		Me.InnerList.Insert(index, column)
+	End Sub
+
+	Friend Sub Remove(ByVal column As UltraGridColumn)
+		Me.InnerList.Remove(column)
+	End Sub
+
+	' The order a drop gives: the headers' columns, level by level.
+	Friend Sub SetOrder(ByVal headers As ArrayList)
+		Me.InnerList.Clear()
+		For Each header As ColumnHeader In headers
+			Me.InnerList.Add(header.Column)
+		Next
+	End Sub
 End Class
 
 Friend Enum DropLocation

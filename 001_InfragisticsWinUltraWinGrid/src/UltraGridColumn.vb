@@ -16,6 +16,8 @@ Public Class UltraGridColumn
 	Private _band As UltraGridBand
 	Private _descriptor As PropertyDescriptor
 	Private _header As ColumnHeader
+	Private _group As UltraGridGroup = Nothing
+	Private _level As Integer = 0
 	Private _width As Integer = 100
 	Private _cellAppearance As Infragistics.Win.Appearance = Nothing
 	Private _mergedCellStyle As MergedCellStyle = MergedCellStyle.Never
@@ -54,6 +56,36 @@ Public Class UltraGridColumn
 		Get
 			Return Me._header
 		End Get
+	End Property
+
+	' The group the column is shown in; setting it moves the column to the end of its level
+	' there.
+	Public Property Group As UltraGridGroup
+		Get
+			Return Me._group
+		End Get
+		Set(ByVal value As UltraGridGroup)
+			If Me._group IsNot Nothing Then Me._group.Columns.Remove(Me)
+			Me._group = value
+			If value IsNot Nothing Then value.Columns.Add(Me)
+			Me._band.Layout.DirtyDataArea()
+		End Set
+	End Property
+
+	' The column's line in its group, from 0 to the band's LevelCount - 1; setting it moves the
+	' column to the end of that level.
+	Public Property Level As Integer
+		Get
+			Return Me._level
+		End Get
+		Set(ByVal value As Integer)
+			Me._level = value
+			If Me._group IsNot Nothing Then
+				Me._group.Columns.Remove(Me)
+				Me._group.Columns.Add(Me)
+			End If
+			Me._band.Layout.DirtyDataArea()
+		End Set
 	End Property
 
 	Public ReadOnly Property DataType As Type
@@ -141,13 +173,6 @@ Public Class UltraGridColumn
 		End Get
 	End Property
 
-	' The column's header line; the grid has no groups, so there is only level 0.
-	Friend ReadOnly Property Level As Integer
-		Get
-			Return 0
-		End Get
-	End Property
-
 	Friend ReadOnly Property EditorOwnerInfo As GridEditorOwnerInfo
 		Get
 			Return Me._editorOwnerInfo
@@ -211,10 +236,9 @@ Public Class ColumnHeader
 		End Get
 	End Property
 
-	' The grid has no groups, so a column belongs to none.
 	Friend ReadOnly Property Group As UltraGridGroup
 		Get
-			Return Nothing
+			Return Me._column.Group
 		End Get
 	End Property
 End Class
@@ -237,6 +261,14 @@ Friend Class GridEditorOwnerInfo
 		Return If(TypeOf value Is DBNull, Nothing, value)
 	End Function
 
+	' The check editor stores its toggled value in the row of the cell it sits in.
+	Public Overrides Sub SetValue(ByVal ownerContext As Object, ByVal value As Object)
+		Dim row As UltraGridRow = DirectCast(DirectCast(ownerContext, UIElement).GetContext(GetType(UltraGridRow), True), UltraGridRow)
+		row.SetCellValue(Me._column, value)
+		Me._column.ResetMergedCells()
+		Me._column.Band.Layout.DirtyDataArea()
+	End Sub
+
 	Public Overrides Function IsReadOnly(ByVal ownerContext As Object) As Boolean
 		Return Me._column.PropertyDescriptor.IsReadOnly
 	End Function
@@ -251,5 +283,20 @@ Friend Class GridEditorOwnerInfo
 		Else
 			DirectCast(ownerContext, CellUIElement).ResolveAppearance(appData, requestedProps)
 		End If
+	End Sub
+
+	' A mouse down on a merged element may put the check element of the cell under the mouse
+	' in edit mode; that cell then becomes the layout's cell in edit mode.
+	Public Overrides Sub OnEditorMouseDown(ByVal element As EmbeddableUIElementBase, ByVal e As EmbeddableMouseDownEventArgs)
+		Dim mergedElem As MergedCellUIElement = TryCast(element.OwnerContext, MergedCellUIElement)
+		If mergedElem Is Nothing Then Return
+
+		mergedElem.OnEmbeddableElementMouseDown(element, e)
+		For Each cellElem As CellUIElement In mergedElem.CellElements
+			Dim editElem As EmbeddableUIElementBase = cellElem.FindEmbeddableUIElement(False)
+			If editElem IsNot Nothing AndAlso editElem.IsInEditMode AndAlso cellElem.Rect.Contains(e.MouseArgs.Location) Then
+				Me._column.Band.Layout.EnterEditMode(cellElem.Row.Cells(Me._column))
+			End If
+		Next
 	End Sub
 End Class

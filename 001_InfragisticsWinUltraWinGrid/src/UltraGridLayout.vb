@@ -4,6 +4,7 @@ Public Class UltraGridLayout
 	Private _bands As New List(Of UltraGridBand)
 	Private _activeCell As UltraGridCell = Nothing
 	Private _activeRow As UltraGridRow = Nothing
+	Private _cellInEditMode As UltraGridCell = Nothing
 	Private _imageRenderer As EmbeddableImageRenderer = Nothing
 	Private _uiElement As UltraGridUIElement
 	#End Region 'Member Variables
@@ -22,12 +23,13 @@ Public Class UltraGridLayout
 		End Get
 	End Property
 
-	' Setting the active cell makes its row the active row.
+	' Setting the active cell makes its row the active row; another cell ends edit mode.
 	Public Property ActiveCell As UltraGridCell
 		Get
 			Return Me.ActiveCellInternal
 		End Get
 		Set(ByVal value As UltraGridCell)
+			If value IsNot Me._cellInEditMode Then Me._cellInEditMode = Nothing
 			Me._activeCell = value
 			If value IsNot Nothing Then Me._activeRow = value.Row
 			Me.DirtyDataArea()
@@ -42,6 +44,7 @@ Public Class UltraGridLayout
 		Set(ByVal value As UltraGridRow)
 			Me._activeRow = value
 			Me._activeCell = Nothing
+			Me._cellInEditMode = Nothing
 			Me.DirtyDataArea()
 		End Set
 	End Property
@@ -69,6 +72,12 @@ Public Class UltraGridLayout
 	Friend ReadOnly Property ActiveRowInternal As UltraGridRow
 		Get
 			Return Me._activeRow
+		End Get
+	End Property
+
+	Friend ReadOnly Property CellInEditMode As UltraGridCell
+		Get
+			Return Me._cellInEditMode
 		End Get
 	End Property
 
@@ -128,6 +137,12 @@ Public Class UltraGridLayout
 		Next
 		cell.Selected = True
 		Me.ActiveCell = cell
+	End Sub
+
+	' The cell becomes the active cell and the one in edit mode.
+	Friend Sub EnterEditMode(ByVal cell As UltraGridCell)
+		Me.ActiveCell = cell
+		Me._cellInEditMode = cell
 	End Sub
 
 	' Lays the data area out again at the next paint.

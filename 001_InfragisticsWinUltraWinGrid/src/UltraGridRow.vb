@@ -64,6 +64,10 @@ Public Class UltraGridRow
 		Return Me._cells.GetCellIfAllocated(column)
 	End Function
 
+	Friend Sub SetCellValue(ByVal column As UltraGridColumn, ByVal value As Object)
+		column.PropertyDescriptor.SetValue(Me._listObject, value)
+	End Sub
+
 	' Unselects the row and its cells.
 	Friend Sub ClearSelection()
 		Me.Selected = False
@@ -148,10 +152,10 @@ Public Class UltraGridCell
 		End Set
 	End Property
 
-	' The grid has no edit mode, so no cell is in it.
+	' Only the active cell can be in edit mode; activating another cell ends it.
 	Public ReadOnly Property IsInEditMode As Boolean
 		Get
-			Return False
+			Return Me Is Me._row.Layout.CellInEditMode
 		End Get
 	End Property
 	#End Region 'Public Properties

@@ -14,20 +14,7 @@ Public Class MergedCellTests
 		table.Rows.Add("Rome", "Fay", True)
 		table.Rows.Add("Oslo", "Gus", False)
 
-		Dim grid As New UltraGrid
-		grid.Size = New Size(360, 170)
-		grid.DataSource = table
-		Column(grid, "City").MergedCellStyle = MergedCellStyle.Always
-		Return grid
-	End Function
-
-	Private Shared Function Column(ByVal grid As UltraGrid, ByVal key As String) As UltraGridColumn
-		Return grid.DisplayLayout.Bands(0).Columns(key)
-	End Function
-
-	Private Shared Function DataArea(ByVal grid As UltraGrid) As DataAreaUIElement
-		grid.DisplayLayout.UIElement.VerifyChildElements()
-		Return grid.DisplayLayout.UIElement.DataArea
+		Return CreateMergedGrid(table, "City")
 	End Function
 
 	Private Shared Function MergedElements(ByVal grid As UltraGrid, ByVal key As String) As List(Of MergedCellUIElement)
@@ -37,20 +24,6 @@ Public Class MergedCellTests
 			If merged IsNot Nothing AndAlso merged.Column.Key = key Then result.Add(merged)
 		Next
 		Return result
-	End Function
-
-	Private Shared Function RowElement(ByVal grid As UltraGrid, ByVal row As UltraGridRow) As RowUIElement
-		Return DirectCast(DataArea(grid).GetDescendant(GetType(RowUIElement), row), RowUIElement)
-	End Function
-
-	Private Shared Function CellElement(ByVal grid As UltraGrid, ByVal row As UltraGridRow, ByVal key As String) As CellUIElement
-		Return DirectCast(RowElement(grid, row).GetDescendant(GetType(CellUIElement), Column(grid, key)), CellUIElement)
-	End Function
-
-	Private Shared Function Render(ByVal grid As UltraGrid) As Bitmap
-		Dim bmp As New Bitmap(grid.Width, grid.Height)
-		grid.DrawToBitmap(bmp, New Rectangle(Point.Empty, grid.Size))
-		Return bmp
 	End Function
 
 	' A pixel near the right edge of the cell, clear of the left-aligned text.
@@ -141,8 +114,7 @@ Public Class MergedCellTests
 		Dim grid As UltraGrid = CreateGrid()
 		Dim cellElem As CellUIElement = CellElement(grid, grid.Rows(2), "City")
 		Dim r As Rectangle = cellElem.Rect
-		Dim args As New MouseEventArgs(MouseButtons.Left, 1, r.X + 5, r.Y + 3, 0)
-		GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(grid, New Object() {args})
+		SendMouse(grid, "OnMouseDown", New Point(r.X + 5, r.Y + 3))
 
 		Dim cell As UltraGridCell = grid.Rows(2).Cells(Column(grid, "City"))
 		Assert.Same(cell, grid.DisplayLayout.ActiveCell)

@@ -9,6 +9,9 @@ using System.Windows.Forms.Design;
 using Infragistics.Win.UltraWinTree;
 using Xunit;
 
+// WinForms under Mono is not safe to drive from several test threads at once.
+[assembly: CollectionBehavior( DisableTestParallelization = true )]
+
 namespace TreeTests
 {
 	public class TreeControlTests

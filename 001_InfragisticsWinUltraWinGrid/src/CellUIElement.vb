@@ -71,12 +71,15 @@ Friend Class CellUIElement
 	End Property
 
 	' When borders merge, the row area's border serves the cell's outer sides and the cells
-	' draw only the lines between them.
+	' draw only the lines between them, also between the levels of a row. Both cells at a line
+	' draw it, since each one's back color covers its whole rect.
 	Public Overrides ReadOnly Property BorderSides As Border3DSide
 		Get
 			If Me.Column.Band.CellBorderOverlap = 0 Then Return Border3DSide.All
 			Dim inner As Rectangle = Me.RowCellAreaElement.RectInsideBorders
 			Dim sides As Border3DSide = Border3DSide.Left Or Border3DSide.Right
+			If Me.Rect.Y > inner.Y Then sides = sides Or Border3DSide.Top
+			If Me.Rect.Bottom < inner.Bottom Then sides = sides Or Border3DSide.Bottom
 			If Me.Rect.X = inner.X Then sides = sides And Not Border3DSide.Left
 			If Me.Rect.Right = inner.Right Then sides = sides And Not Border3DSide.Right
 			Return sides

@@ -81,7 +81,7 @@ Friend Class DataAreaUIElement
 		Dim rowWidth As Integer = right + 1 - area.X
 		Dim rowElements As New ArrayList
 		Dim rows As ReadOnlyCollection(Of UltraGridRow) = Me._layout.Grid.Rows
-		Dim y As Integer = top + rowStep
+		Dim y As Integer = area.Y + band.GetHeadersHeight(lineHeight)
 		Dim index As Integer = Me._layout.Grid.FirstVisibleRowIndex
 		While index < rows.Count AndAlso y < area.Bottom
 			Dim rowElem As New RowUIElement(Me, rows(index))

@@ -79,6 +79,7 @@ Public Class GroupsCollection
 	Public Function Add(ByVal key As String) As UltraGridGroup
 		Dim group As New UltraGridGroup(Me._band, key)
 		Me.InnerList.Add(group)
+		Me._band.Layout.Grid.UpdateScrollBar()
 		Me._band.Layout.DirtyDataArea()
 		Return group
 	End Function

@@ -125,7 +125,7 @@ Public Class UltraGrid
 
 	#Region "Scrolling"
 	' LargeChange is the number of rows that fit whole, so the last page ends with the last row.
-	Private Sub UpdateScrollBar()
+	Friend Sub UpdateScrollBar()
 		Dim rowsInView As Integer = Math.Max(1, Me._layout.GetRowsInView(Me.ClientSize.Height))
 		Me._scrollBar.Maximum = Math.Max(0, Me._rows.Count - 1)
 		Me._scrollBar.LargeChange = rowsInView

@@ -43,6 +43,7 @@ Public Class UltraGridBand
 		End Get
 		Set(ByVal value As Integer)
 			Me._levelCount = value
+			Me._layout.Grid.UpdateScrollBar()
 			Me._layout.DirtyDataArea()
 		End Set
 	End Property
@@ -85,6 +86,15 @@ Public Class UltraGridBand
 	Friend Function GetRowHeight(ByVal lineHeight As Integer) As Integer
 		Dim lines As Integer = If(Me._groups.Count = 0, 1, Me._levelCount)
 		Return lines * lineHeight - (lines - 1) * Me.CellBorderOverlap
+	End Function
+
+	' The height from the top of the headers to the top of the first row: a group header line
+	' when the band has groups, then a row's height of column headers, the first row sharing
+	' their bottom line.
+	Friend Function GetHeadersHeight(ByVal lineHeight As Integer) As Integer
+		Dim height As Integer = Me.GetRowHeight(lineHeight) - Me.CellBorderOverlap
+		If Me._groups.Count > 0 Then height += lineHeight - Me.CellBorderOverlap
+		Return height
 	End Function
 
 	' The rects of the columns in column order: without groups side by side from left; with

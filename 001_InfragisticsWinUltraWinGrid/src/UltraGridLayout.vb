@@ -89,7 +89,7 @@ Public Class UltraGridLayout
 		End Get
 	End Property
 
-	' Headers and rows are one line of text high.
+	' A header line and a line of a row are one line of text high.
 	Friend ReadOnly Property RowHeight As Integer
 		Get
 			Return Me._grid.Font.Height + 6
@@ -99,8 +99,9 @@ Public Class UltraGridLayout
 	' The number of rows that fit whole in a data area of the given height, under the headers.
 	Friend Function GetRowsInView(ByVal height As Integer) As Integer
 		If Me._bands.Count = 0 Then Return 0
-		Dim rowStep As Integer = Me.RowHeight - Me._bands(0).CellBorderOverlap
-		Return Math.Max(0, (height - Me.RowHeight) \ rowStep)
+		Dim band As UltraGridBand = Me._bands(0)
+		Dim rowStep As Integer = band.GetRowHeight(Me.RowHeight) - band.CellBorderOverlap
+		Return Math.Max(0, (height - band.GetHeadersHeight(Me.RowHeight) - band.CellBorderOverlap) \ rowStep)
 	End Function
 
 	' Two adjacent borders can be drawn as one line when both styles allow it. The grid has no

@@ -655,7 +655,7 @@ namespace Infragistics.Win.UltraWinTree
 
 			set
 			{
-				if ( value != this.editorControl )
+				if ( value != this.editorControl || null != this.editorControlName )
 				{
 					// Null is allowed and clears the editor control. Any other control must
 					// implement IProvidesEmbeddableEditor.
@@ -1768,9 +1768,8 @@ namespace Infragistics.Win.UltraWinTree
 		/// </summary>
 		public void PerformAutoResize( )
 		{
-			// The parameterless overload always sizes from the visible nodes, whatever
-			// AutoSizeMode holds.
-			this.columnSet.LayoutManager.PerformAutoResize( this, ColumnAutoSizeMode.VisibleNodes );
+			// The parameterless overload sizes by the resolved AutoSizeMode.
+			this.columnSet.LayoutManager.PerformAutoResize( this, ColumnAutoSizeMode.Default );
 		}
 
 		#endregion //PerformAutoResize

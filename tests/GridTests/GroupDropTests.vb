@@ -147,5 +147,20 @@ Public Class GroupDropTests
 		Drag(grid, "A", LeftHalf(CellRect(grid, "C")))
 		Assert.Equal("A0 B0 C0 D1", Order(grid, "G1"))
 	End Sub
+
+	<Fact>
+	Public Sub ThePageSizeCountsTheRowsThatFitWholeUnderTheGroupHeaders()
+		Dim grid As UltraGrid = CreateGrid()
+		Dim row As Rectangle = RowElement(grid, grid.Rows(0)).Rect
+		Assert.Equal(1, grid.DisplayLayout.GetRowsInView(row.Bottom))
+		Assert.Equal(0, grid.DisplayLayout.GetRowsInView(row.Bottom - 1))
+	End Sub
+
+	<Fact>
+	Public Sub TheCellsOnBothLevelsOfARowDrawTheLineBetweenThem()
+		Dim grid As UltraGrid = CreateGrid()
+		Assert.Equal(Border3DSide.Right Or Border3DSide.Bottom, CellElement(grid, grid.Rows(0), "A").BorderSides)
+		Assert.Equal(Border3DSide.Right Or Border3DSide.Top, CellElement(grid, grid.Rows(0), "D").BorderSides)
+	End Sub
 	#End Region 'Rules
 End Class

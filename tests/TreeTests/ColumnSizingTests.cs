@@ -221,6 +221,55 @@ namespace TreeTests
 			Assert.False( item.IsSelectable );
 		}
 
+		#region Slips
+
+		// AutoSizeMode says how calls to PerformAutoResize size the column: None leaves it alone.
+		[Fact]
+		public void ParameterlessPerformAutoResizeFollowsAutoSizeMode()
+		{
+			UltraTree tree = TreeWithColumns();
+			UltraTreeNodeColumn column = Column( tree, 0 );
+			tree.Nodes.Add( "a", null ).SetCellValue( column, "a text much wider than the column's header" );
+
+			column.AutoSizeMode = ColumnAutoSizeMode.None;
+			column.PerformAutoResize();
+			Assert.Equal( 100, column.LayoutInfo.PreferredCellSize.Width );
+		}
+
+		// Setting EditorControl to null (ResetEditorControl) drops a deserialized control name.
+		[Fact]
+		public void ResetEditorControlDropsTheDeserializedControlName()
+		{
+			using ( Form form = new Form() )
+			{
+				UltraTree tree = new UltraTree();
+				EditorBox box = new EditorBox { Name = "box" };
+				form.Controls.Add( box );
+				form.Controls.Add( tree );
+				tree.ColumnSettings.ColumnSets.Add( "S" ).Columns.Add( "c" ).EditorControl = box;
+
+				UltraTreeColumnSet copy;
+				using ( System.IO.MemoryStream stream = new System.IO.MemoryStream() )
+				{
+					System.Runtime.Serialization.Formatters.Binary.BinaryFormatter formatter = new System.Runtime.Serialization.Formatters.Binary.BinaryFormatter();
+					formatter.Serialize( stream, tree.ColumnSettings.ColumnSets[ 0 ] );
+					stream.Position = 0;
+					copy = (UltraTreeColumnSet)formatter.Deserialize( stream );
+				}
+
+				copy.Columns[ 0 ].ResetEditorControl();
+				( (System.Collections.IList)tree.ColumnSettings.ColumnSets ).Add( copy );
+				Assert.Null( copy.Columns[ 0 ].EditorControl );
+			}
+		}
+
+		private class EditorBox : TextBox, IProvidesEmbeddableEditor
+		{
+			public EmbeddableEditorBase Editor { get { return null; } }
+		}
+
+		#endregion Slips
+
 		// A header element of the base library: a UIElement whose context is the column.
 		private class HeaderElement : UIElement
 		{

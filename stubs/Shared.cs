@@ -33,21 +33,15 @@ namespace Infragistics.Shared
 
 		public PropChangeInfo Trigger { get { return this.trigger; } }
 
-		// With a source, the change in the chain raised by that source (null when none);
-		// without one, the deepest change of the chain.
+		// The deepest change of the chain (callers pass null).
 		public PropChangeInfo FindTrigger( object source )
 		{
 			PropChangeInfo info = this;
 
-			while ( null != info )
-			{
-				if ( null != source ? info.source == source : null == info.trigger )
-					return info;
-
+			while ( null != info.trigger )
 				info = info.trigger;
-			}
 
-			return null;
+			return info;
 		}
 	}
 

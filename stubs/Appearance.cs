@@ -116,16 +116,6 @@ namespace Infragistics.Win
 	{
 		private ArrayList list = new ArrayList();
 
-		public int Count
-		{
-			get { return this.list.Count; }
-		}
-
-		public AppearanceBase this[ int index ]
-		{
-			get { return (AppearanceBase)this.list[ index ]; }
-		}
-
 		// The appearance with that key, or null.
 		public AppearanceBase this[ string key ]
 		{

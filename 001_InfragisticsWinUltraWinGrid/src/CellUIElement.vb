@@ -114,11 +114,6 @@ Friend Class CellUIElement
 		Me.Column.ResolveCellAppearance(appData, requestedProps, Me.IsSelected)
 	End Sub
 
-	Public Overrides Function GetContext(ByVal type As Type, ByVal checkParentElementContexts As Boolean) As Object
-		If GetType(UltraGridCell) Is type Then Return Me.Row.Cells(Me.Column)
-		Return MyBase.GetContext(type, checkParentElementContexts)
-	End Function
-
 	Protected Overrides Sub InitAppearance(ByRef appData As AppearanceData, ByRef requestedProps As AppearancePropFlags)
 		Me.ResolveAppearance(appData, requestedProps)
 	End Sub

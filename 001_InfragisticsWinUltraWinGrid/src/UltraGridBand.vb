@@ -54,6 +54,7 @@ Public Class UltraGridBand
 		End Get
 		Set(ByVal value As UIElementBorderStyle)
 			Me._borderStyleCell = value
+			Me._layout.Grid.UpdateScrollBar()
 			Me._layout.DirtyDataArea()
 		End Set
 	End Property

@@ -254,17 +254,19 @@ Friend Class GridEditorOwnerInfo
 		Me._column = column
 	End Sub
 
-	' A merged cell element answers with its start row.
+	' The row of the element: a merged cell element answers with its start row.
+	Private Shared Function GetRow(ByVal ownerContext As Object) As UltraGridRow
+		Return DirectCast(DirectCast(ownerContext, UIElement).GetContext(GetType(UltraGridRow), True), UltraGridRow)
+	End Function
+
 	Public Overrides Function GetValue(ByVal ownerContext As Object) As Object
-		Dim row As UltraGridRow = DirectCast(DirectCast(ownerContext, UIElement).GetContext(GetType(UltraGridRow), True), UltraGridRow)
-		Dim value As Object = row.GetCellValue(Me._column)
+		Dim value As Object = GetRow(ownerContext).GetCellValue(Me._column)
 		Return If(TypeOf value Is DBNull, Nothing, value)
 	End Function
 
 	' The check editor stores its toggled value in the row of the cell it sits in.
 	Public Overrides Sub SetValue(ByVal ownerContext As Object, ByVal value As Object)
-		Dim row As UltraGridRow = DirectCast(DirectCast(ownerContext, UIElement).GetContext(GetType(UltraGridRow), True), UltraGridRow)
-		row.SetCellValue(Me._column, value)
+		GetRow(ownerContext).SetCellValue(Me._column, value)
 		Me._column.ResetMergedCells()
 		Me._column.Band.Layout.DirtyDataArea()
 	End Sub

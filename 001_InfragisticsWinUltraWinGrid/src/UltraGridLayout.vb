@@ -127,8 +127,6 @@ Public Class UltraGridLayout
 
 	Friend Sub ClearBands()
 		Me._bands.Clear()
-		Me._activeCell = Nothing
-		Me._activeRow = Nothing
 	End Sub
 
 	' A click on a cell makes it the active cell and the only selected one.

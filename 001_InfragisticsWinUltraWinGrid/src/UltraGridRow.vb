@@ -135,12 +135,6 @@ Public Class UltraGridCell
 		End Get
 	End Property
 
-	Public ReadOnly Property Value As Object
-		Get
-			Return Me._row.GetCellValue(Me._column)
-		End Get
-	End Property
-
 	Public Property Selected As Boolean
 		Get
 			Return Me._selected

@@ -22,7 +22,6 @@ namespace Infragistics.Win.UltraWinTree
 	public enum NodeLayoutLabelPosition
 	{
 		Default,
-		Left,
 		Right
 	}
 

@@ -27,24 +27,8 @@ namespace Infragistics.Win.UltraWinTree
 	[AttributeUsage( AttributeTargets.Property )]
 	internal sealed class LocalizedDescriptionAttribute : DescriptionAttribute
 	{
-		private bool localized;
-
-		internal LocalizedDescriptionAttribute( string key ) : base( key )
+		internal LocalizedDescriptionAttribute( string key ) : base( SR.GetString( key ) )
 		{
-		}
-
-		public override string Description
-		{
-			get
-			{
-				if ( !this.localized )
-				{
-					this.localized = true;
-					this.DescriptionValue = SR.GetString( base.Description );
-				}
-
-				return base.Description;
-			}
 		}
 	}
 

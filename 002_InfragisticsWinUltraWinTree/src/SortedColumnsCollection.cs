@@ -106,13 +106,28 @@ namespace Infragistics.Win.UltraWinTree
 				column.SetSortType( sortType, true );
 		}
 
-		// Re-binds the collection and its columns to the set (after deserialization).
+		// Re-binds the collection and its columns to the set (after deserialization). A restored
+		// clone no longer knows the column it was cloned from: that is the set's column with its key.
 		internal void InitColumnSet( UltraTreeColumnSet columnSet )
 		{
 			this.columnSet = columnSet;
 
 			foreach ( UltraTreeNodeColumn column in this )
+			{
 				column.InitColumnSet( columnSet );
+
+				if ( null == column.ClonedFromColumn && columnSet.HasColumns )
+				{
+					foreach ( UltraTreeNodeColumn setColumn in columnSet.Columns )
+					{
+						if ( setColumn.Key == column.Key )
+						{
+							column.SetClonedFromColumn( setColumn );
+							break;
+						}
+					}
+				}
+			}
 		}
 	}
 

@@ -60,7 +60,7 @@ namespace Infragistics.Win.UltraWinTree
 		internal void ColumnSpanResizeDragMove( Point point, UIElement element, HeaderLayoutItem headerItem, CellLayoutItem cellItem )
 		{
 			if ( null != this.spanColumn )
-				this.span = this.GetSpan( point, element, headerItem, cellItem );
+				this.span = this.GetSpan( point, element );
 		}
 
 		internal void ColumnSpanResizeDragEnd( Point point, UIElement element, HeaderLayoutItem headerItem, CellLayoutItem cellItem )
@@ -97,9 +97,8 @@ namespace Infragistics.Win.UltraWinTree
 		// The visible columns from the dragged one on are laid out from the element's left edge
 		// by their widths (top edge by their heights when vertical); the span is the number of
 		// them that start before the point, at least 1.
-		private int GetSpan( Point point, UIElement element, HeaderLayoutItem headerItem, CellLayoutItem cellItem )
+		private int GetSpan( Point point, UIElement element )
 		{
-			bool isCell = element is UltraTreeNodeCellUIElement;
 			VisibleColumnsCollection columns = this.spanColumn.ColumnSet.VisibleColumns;
 			int edge = this.spanHorizontal ? element.Rect.Left : element.Rect.Top;
 			int target = this.spanHorizontal ? point.X : point.Y;
@@ -111,14 +110,7 @@ namespace Infragistics.Win.UltraWinTree
 
 			for ( ; i < columns.Count && edge < target; i++ )
 			{
-				UltraTreeNodeColumn column = columns[ i ];
-				ColumnLayoutItemBase item;
-
-				if ( column == this.spanColumn )
-					item = isCell ? (ColumnLayoutItemBase)cellItem : headerItem;
-				else
-					item = isCell ? (ColumnLayoutItemBase)column.CellLayoutItem : column.HeaderLayoutItem;
-
+				ColumnLayoutItemBase item = ColumnSetLayoutManager.GetLayoutItem( columns[ i ], element );
 				Size size = ColumnSetLayoutManager.GetPreferredSize( item );
 
 				edge += this.spanHorizontal ? size.Width : size.Height;

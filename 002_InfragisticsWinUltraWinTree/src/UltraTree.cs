@@ -53,16 +53,8 @@ namespace Infragistics.Win.UltraWinTree
 
 	public class AfterSortChangeEventArgs : EventArgs
 	{
-		private SortedColumnsCollection sortedColumns;
-
 		internal AfterSortChangeEventArgs( SortedColumnsCollection sortedColumns )
 		{
-			this.sortedColumns = sortedColumns;
-		}
-
-		public SortedColumnsCollection SortedColumns
-		{
-			get { return this.sortedColumns; }
 		}
 	}
 

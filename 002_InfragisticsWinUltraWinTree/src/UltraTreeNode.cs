@@ -34,7 +34,6 @@ namespace Infragistics.Win.UltraWinTree
 		public string Key
 		{
 			get { return this.key; }
-			set { this.key = value; }
 		}
 
 		// The node text is the NodeTextColumn's cell when the node's column set has one.

@@ -40,10 +40,15 @@ Public Class MergedCellTests
 		Return count
 	End Function
 
-	Private Shared Sub ScrollTo(ByVal grid As UltraGrid, ByVal rowIndex As Integer)
+	Private Shared Function VerticalScrollBar(ByVal grid As UltraGrid) As VScrollBar
 		For Each control As Control In grid.Controls
-			If TypeOf control Is VScrollBar Then DirectCast(control, VScrollBar).Value = rowIndex
+			If TypeOf control Is VScrollBar Then Return DirectCast(control, VScrollBar)
 		Next
+		Return Nothing
+	End Function
+
+	Private Shared Sub ScrollTo(ByVal grid As UltraGrid, ByVal rowIndex As Integer)
+		VerticalScrollBar(grid).Value = rowIndex
 	End Sub
 	#End Region 'Helpers
 
@@ -243,6 +248,19 @@ Public Class MergedCellTests
 		berlin = MergedElements(grid, "City")(0)
 		Assert.Equal(Border3DSide.All, berlin.BorderSides)
 		Assert.Equal(RowElement(grid, grid.Rows(0)).Rect.Bottom, RowElement(grid, grid.Rows(1)).Rect.Y)
+	End Sub
+
+	<Fact>
+	Public Sub TheLastPageEndsWithTheLastRowAfterTheBorderStyleChanges()
+		Dim grid As UltraGrid = CreateGrid()
+		' Four rows fit with merging borders, three without.
+		grid.Height = 5 * grid.DisplayLayout.RowHeight - 4
+		grid.DisplayLayout.Bands(0).BorderStyleCell = UIElementBorderStyle.Inset
+
+		' The scroll bar's last value shows the last page.
+		Dim bar As VScrollBar = VerticalScrollBar(grid)
+		bar.Value = bar.Maximum - bar.LargeChange + 1
+		Assert.True(RowElement(grid, grid.Rows(6)).Rect.Bottom <= DataArea(grid).Rect.Bottom)
 	End Sub
 
 	<Fact>

@@ -3,7 +3,9 @@ using System.Collections;
 using System.ComponentModel;
 using System.Data;
 using System.Drawing.Design;
+using System.IO;
 using System.Linq;
+using System.Runtime.Serialization.Formatters.Binary;
 using System.Windows.Forms;
 using System.Windows.Forms.Design;
 using Infragistics.Win.UltraWinTree;
@@ -150,6 +152,35 @@ namespace TreeTests
 			// A node added afterwards takes its place by the sort too.
 			tree.Nodes.Add( "n3", null ).SetCellValue( column, 4 );
 			Assert.Equal( "n0,n3,n2,n1", Order( tree.Nodes ) );
+		}
+
+		// The restored sorted column sorts by its column's cells, and sorting by that column again
+		// replaces it instead of adding a second entry.
+		[Fact]
+		public void RestoredSortedColumnsSortByTheirColumn()
+		{
+			UltraTree tree = TreeWithRows();
+			tree.ColumnSettings.RootColumnSet.Columns[ 0 ].SortType = SortType.Descending;
+
+			UltraTreeColumnSet copy;
+			using ( MemoryStream stream = new MemoryStream() )
+			{
+				BinaryFormatter formatter = new BinaryFormatter();
+				formatter.Serialize( stream, tree.ColumnSettings.RootColumnSet );
+				stream.Position = 0;
+				copy = (UltraTreeColumnSet)formatter.Deserialize( stream );
+			}
+
+			UltraTree tree2 = new UltraTree();
+			tree2.Nodes.ColumnSet = copy;
+			foreach ( int value in new[] { 1, 3, 2 } )
+				tree2.Nodes.Add( "n" + value, null ).SetCellValue( copy.Columns[ 0 ], value );
+
+			Assert.Equal( "n3,n2,n1", Order( tree2.Nodes ) );
+
+			copy.Columns[ 0 ].SortType = SortType.Ascending;
+			Assert.Single( copy.SortedColumns );
+			Assert.Equal( "n1,n2,n3", Order( tree2.Nodes ) );
 		}
 
 		[Fact]

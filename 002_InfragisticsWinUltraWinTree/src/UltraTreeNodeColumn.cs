@@ -1243,17 +1243,15 @@ namespace Infragistics.Win.UltraWinTree
 			set
 			{
 				// The set is skipped when the value is unchanged. While the column belongs to a
-				// column set, the new sort type is handed to the set's Sort together with the
-				// tree, and the field is not written here.
+				// column set, the new sort type is handed to the set's Sort together with its
+				// tree, if any, and the field is not written here.
 				if ( value != this.sortType )
 				{
 					if ( null != this.columnSet )
 					{
+						// Without a tree, Sort only records the new sort in the set's sorted columns.
 						UltraTree tree = this.Control;
-						if ( null != tree )
-						{
-							this.columnSet.Sort( this, value, tree, false );
-						}
+						this.columnSet.Sort( this, value, tree, false );
 					}
 					else
 						this.SetSortType( value, true );

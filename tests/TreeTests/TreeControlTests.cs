@@ -100,6 +100,16 @@ namespace TreeTests
 			Assert.Equal( new[] { "A", "B" }, set.SortedColumns.Cast<UltraTreeNodeColumn>().Select( c => c.Key ) );
 			Assert.Equal( SortType.Descending, set.Columns[ 1 ].SortType );
 			Assert.Equal( 2, afterCount );
+
+			// A set that no tree holds yet keeps the sort and sorts once a tree uses it.
+			UltraTreeColumnSet detached = new UltraTreeColumnSet();
+			detached.Columns.Add( "A" ).SortType = SortType.Descending;
+			Assert.Equal( SortType.Descending, detached.Columns[ 0 ].SortType );
+			UltraTree tree2 = new UltraTree();
+			tree2.Nodes.ColumnSet = detached;
+			foreach ( int value in new[] { 1, 3, 2 } )
+				tree2.Nodes.Add( "n" + value, null ).SetCellValue( detached.Columns[ 0 ], value );
+			Assert.Equal( "n3,n2,n1", Order( tree2.Nodes ) );
 		}
 
 		[Fact]

@@ -948,13 +948,11 @@ namespace Infragistics.Win.UltraWinTree
 		{
 			get
 			{
-				UltraTreeColumnSet columnSet = this;
-
 				// find the first column whose CanShowExpansionIndicator is not false
 				//
-				for (int i = 0; i < columnSet.VisibleColumns.Count; i++)
+				for (int i = 0; i < this.VisibleColumns.Count; i++)
 				{
-					UltraTreeNodeColumn column = columnSet.VisibleColumns[i];
+					UltraTreeNodeColumn column = this.VisibleColumns[i];
 
 					if ( column.SettingsResolved.CanShowExpansionIndicator )
 						return column;
@@ -1676,7 +1674,7 @@ namespace Infragistics.Win.UltraWinTree
 		{
 			// Zero means no mapped property. Changes that are neither a root appearance nor a
 			// PropertyIds value therefore stay Uninitialized and are not re-raised.
-			PropertyIds  propId = 0;
+			PropertyIds  propId = PropertyIds.Uninitialized;
 
 			#region Translate Source Into PropertyId
 
@@ -1740,7 +1738,7 @@ namespace Infragistics.Win.UltraWinTree
 			// Unmapped changes still reach the base handler, but this object does not raise its
 			// own notification for them.
 			if ( PropertyIds.Uninitialized != propId )
-				this.NotifyPropChange( (System.Enum) propId, propChange );
+				this.NotifyPropChange( propId, propChange );
 
 			base.OnSubObjectPropChanged (propChange);
 		}
@@ -2012,7 +2010,7 @@ namespace Infragistics.Win.UltraWinTree
 			// The holder is serialized, not the appearance, so a reference into the control's
 			// Appearances collection can be restored.
 			if ( this.ShouldSerializeCellAppearance( ) )
-				Utils.SerializeProperty( info, "CellAppearance", (object)this.cellAppearanceHolder );
+				Utils.SerializeProperty( info, "CellAppearance", this.cellAppearanceHolder );
 
 			if ( this.ShouldSerializeCellWrapText( ) )
 				Utils.SerializeProperty( info, "CellWrapText", this.CellWrapText );
@@ -2021,7 +2019,7 @@ namespace Infragistics.Win.UltraWinTree
 				Utils.SerializeProperty( info, "ColumnAutoSizeMode", this.columnAutoSizeMode );
 
 			if ( this.ShouldSerializeColumnHeaderAppearance( ) )
-				Utils.SerializeProperty( info, "ColumnHeaderAppearance", (object)this.columnHeaderAppearanceHolder );
+				Utils.SerializeProperty( info, "ColumnHeaderAppearance", this.columnHeaderAppearanceHolder );
 
 			if ( this.ShouldSerializeColumnHeaderImageSize( ) )
 				Utils.SerializeProperty( info, "ColumnHeaderImageSize", this.columnHeaderImageSize );
@@ -2348,7 +2346,7 @@ namespace Infragistics.Win.UltraWinTree
                     if ( info != null ) 
                     { 
                         return new System.ComponentModel.Design.Serialization.InstanceDescriptor( info, 
-                            (ICollection)new object[]{}, false );
+                            new object[]{}, false );
                     }
                 }
 

@@ -1,4 +1,3 @@
-using SubObjectPropChangeEventHandler = Infragistics.Shared.PropChangeEventHandler;
 using System;
 using System.Windows.Forms;
 using System.Drawing;
@@ -461,8 +460,7 @@ namespace Infragistics.Win.UltraWinTree
 		[EditorBrowsable( EditorBrowsableState.Never )]
 		public  bool ShouldSerializeAutoGenerateColumnSets()
 		{
-			bool several = true;
-			return several != this.autoGenerateColumnSets;
+			return defaultAutoGenerateColumnSets != this.autoGenerateColumnSets;
 		}
 
 		/// <summary>
@@ -595,7 +593,7 @@ namespace Infragistics.Win.UltraWinTree
 				if ( this.cellAppearanceHolder == null )
 				{
 					this.cellAppearanceHolder = new AppearanceHolder();
-					this.cellAppearanceHolder.SubObjectPropChanged +=new SubObjectPropChangeEventHandler(this.SubObjectPropChangeHandler);
+					this.cellAppearanceHolder.SubObjectPropChanged +=new PropChangeEventHandler(this.SubObjectPropChangeHandler);
 				}
 
 				// Check to see if we can resolve the appearance to the owning control's Appearances collection.
@@ -613,7 +611,7 @@ namespace Infragistics.Win.UltraWinTree
 				if ( this.cellAppearanceHolder == null )
 				{
 					this.cellAppearanceHolder = new AppearanceHolder();
-					this.cellAppearanceHolder.SubObjectPropChanged +=new SubObjectPropChangeEventHandler(this.SubObjectPropChangeHandler);
+					this.cellAppearanceHolder.SubObjectPropChanged +=new PropChangeEventHandler(this.SubObjectPropChangeHandler);
 				}
 
 				// The setter does not bind the holder to the owner's collection. That happens on
@@ -784,7 +782,7 @@ namespace Infragistics.Win.UltraWinTree
 				if ( this.columnHeaderAppearanceHolder == null )
 				{
 					this.columnHeaderAppearanceHolder = new AppearanceHolder();
-					this.columnHeaderAppearanceHolder.SubObjectPropChanged +=new SubObjectPropChangeEventHandler(this.SubObjectPropChangeHandler);
+					this.columnHeaderAppearanceHolder.SubObjectPropChanged +=new PropChangeEventHandler(this.SubObjectPropChangeHandler);
 				}
 
 				// Check to see if we can resolve the appearance to the owning control's Appearances collection.
@@ -802,7 +800,7 @@ namespace Infragistics.Win.UltraWinTree
 				if ( this.columnHeaderAppearanceHolder == null )
 				{
 					this.columnHeaderAppearanceHolder = new AppearanceHolder();
-					this.columnHeaderAppearanceHolder.SubObjectPropChanged +=new SubObjectPropChangeEventHandler(this.SubObjectPropChangeHandler);
+					this.columnHeaderAppearanceHolder.SubObjectPropChanged +=new PropChangeEventHandler(this.SubObjectPropChangeHandler);
 				}
 
 				if ( value != this.columnHeaderAppearanceHolder.Appearance )
@@ -1319,15 +1317,15 @@ namespace Infragistics.Win.UltraWinTree
 					// load where RootColumnSetIndex is assigned before ColumnSets is filled, is
 					// kept here and resolved on the first read. HasColumnSets is checked first so
 					// that a pending index does not force an empty collection into being.
-					ColumnSetsCollection settings = this.HasColumnSets ? this.ColumnSets : null;
+					ColumnSetsCollection columnSets = this.HasColumnSets ? this.ColumnSets : null;
 
-					if ( settings != null )
+					if ( columnSets != null )
 					{
 						// An index outside 0..Count-1 is dropped, not thrown. With three sets, an
 						// index of 1 picks the second set and an index of 5 leaves rootColumnSet
 						// as it was.
-						if ( this.rootColumnSetIndex >= 0 && this.rootColumnSetIndex < settings.Count )
-							this.rootColumnSet = settings[ this.rootColumnSetIndex ];
+						if ( this.rootColumnSetIndex >= 0 && this.rootColumnSetIndex < columnSets.Count )
+							this.rootColumnSet = columnSets[ this.rootColumnSetIndex ];
 
 						// The index is cleared only once a collection was there to check it
 						// against. When no column sets exist yet it stays pending, so a later read
@@ -1407,7 +1405,7 @@ namespace Infragistics.Win.UltraWinTree
 		/// </summary>
 		public void ResetRootColumnSet()
 		{
-			// Reset the ColumnSet in the holder back to an empty one.
+			// Reset the root ColumnSet's contents, keeping the object.
 			if ( this.rootColumnSet != null )
 			{
 				this.rootColumnSet.Reset();
@@ -1714,16 +1712,16 @@ namespace Infragistics.Win.UltraWinTree
 		/// <param name="propChange">PropChangeInfo object describing the change</param>
 		protected override void OnSubObjectPropChanged( PropChangeInfo propChange )
 		{
-			PropertyIds propId = 0;
+			PropertyIds propId = PropertyIds.Uninitialized;
 
 			// Changes inside the two appearances are reported under the property that holds them,
 			// so listeners see CellAppearance or ColumnHeaderAppearance and not a generic
 			// appearance change. The Has checks keep this from creating holders.
-			if ( propChange.Source is AppearanceBase && this.HasCellAppearance && (object)propChange.Source == (object)this.cellAppearanceHolder.RootAppearance )
+			if ( propChange.Source is AppearanceBase && this.HasCellAppearance && propChange.Source == this.cellAppearanceHolder.RootAppearance )
 			{
 				propId = PropertyIds.CellAppearance;
 			}
-			else if ( propChange.Source is AppearanceBase && this.HasColumnHeaderAppearance && (object)propChange.Source == (object)this.columnHeaderAppearanceHolder.RootAppearance )
+			else if ( propChange.Source is AppearanceBase && this.HasColumnHeaderAppearance && propChange.Source == this.columnHeaderAppearanceHolder.RootAppearance )
 			{
 				propId = PropertyIds.ColumnHeaderAppearance;
 			}
@@ -1737,7 +1735,7 @@ namespace Infragistics.Win.UltraWinTree
 
 			// if propId is not defined, just pass it on, otherwise notify of the change
 			//
-			if ( 0 != propId )
+			if ( PropertyIds.Uninitialized != propId )
 				this.NotifyPropChange( propId, propChange );
 
 			// The base class is always called, whether or not a change was raised above.
@@ -1853,9 +1851,8 @@ namespace Infragistics.Win.UltraWinTree
 			// which also passes it to ColumnSets.
 			this.owningControl = null;
 
-			// Fields are set explicitly because field initializers do not run for this constructor
-			// path. Every entry that is absent from the stream must find the default already in
-			// place.
+			// Fields are set explicitly: every entry that is absent from the stream must find the
+			// default already in place.
 			allowSorting = DefaultableBoolean.Default;
 			allowColMoving = GridBagLayoutAllowMoving.Default;
 			allowCellSizing = LayoutSizing.Default;

@@ -1819,7 +1819,7 @@ namespace Infragistics.Win.UltraWinTree
 		{
             // Zero stands for "no matching property". Notification below is raised only when one
             // of the branches identified a property.
-            PropertyIds prop = (PropertyIds)0; 
+            PropertyIds prop = PropertyIds.Uninitialized; 
             
 			// The source is compared with each holder's root appearance by reference. The cell
 			// holder is checked before the header holder, so if both resolve to the same
@@ -1843,7 +1843,7 @@ namespace Infragistics.Win.UltraWinTree
             else if ( propChange.PropId is PropertyIds )
                 prop = (PropertyIds)propChange.PropId;
 
-			if ( 0 != (int)prop )
+			if ( PropertyIds.Uninitialized != prop )
 				this.NotifyPropChange( prop, propChange );
 			
 			// propagate the notification up the line
@@ -1971,9 +1971,8 @@ namespace Infragistics.Win.UltraWinTree
 		/// <param name="context"></param>
 		protected UltraTreeNodeColumn( SerializationInfo info, StreamingContext context ) 
 		{
-			// Every field is assigned here because this constructor does not run the field
-			// initializers' normal construction path through the other constructors. Reset below
-			// then brings public state to defaults before any saved entries are applied.
+			// Every field is set to its default here. Reset below then brings public state to
+			// defaults before any saved entries are applied.
 			this.columnSet = null;
 			this.allowSorting = DefaultableBoolean.Default;
 			this.allowMoving = Infragistics.Win.Layout.GridBagLayoutAllowMoving.Default;
@@ -2317,23 +2316,23 @@ namespace Infragistics.Win.UltraWinTree
 				//
 				range.upDownAdjustmentBar     = Rectangle.Empty;
 
-				ILayoutItem spanningIAdjustableLayoutItem = null;
+				ILayoutItem spanningLayoutItem = null;
 					
 				// Cell elements span with the cell layout item, and any other element uses the
 				// header layout item.
 				if ( ( element is UltraTreeNodeCellUIElement ) )
-					spanningIAdjustableLayoutItem = this.CellLayoutItem;
+					spanningLayoutItem = this.CellLayoutItem;
 				else
-					spanningIAdjustableLayoutItem = this.HeaderLayoutItem;
+					spanningLayoutItem = this.HeaderLayoutItem;
 
 				// The limit is (top + minimum height) - bottom, capped at 0. For example, top 100,
 				// bottom 160 and minimum height 20 give -40, so the edge can move up 40 pixels. An
 				// element already at its minimum height gives 0 and cannot shrink.
-				if ( null != spanningIAdjustableLayoutItem )
+				if ( null != spanningLayoutItem )
 					// Allow the span up down resize if the height of the element is greater than minimum 
 					// height we can resize the element to.
 					//
-					range.maxDeltaUp   = Math.Min( 0, element.Rect.Top + spanningIAdjustableLayoutItem.MinimumSize.Height - element.Rect.Bottom );
+					range.maxDeltaUp   = Math.Min( 0, element.Rect.Top + spanningLayoutItem.MinimumSize.Height - element.Rect.Bottom );
 			}
 		}
 		#endregion // GetAdjustmentRange
@@ -2388,7 +2387,7 @@ namespace Infragistics.Win.UltraWinTree
 		
 		#region OnNewDeltaY
 
-		void IAdjustableLayoutItem.OnNewDeltaY( int newDeltaX, UIElement element )
+		void IAdjustableLayoutItem.OnNewDeltaY( int newDeltaY, UIElement element )
 		{
 			UltraTree tree = this.Control;
 

@@ -241,7 +241,6 @@ Public Class MergedCellUIElement
 
 		If Me.CellElements.Count > 0 Then
 			firstCellElem = DirectCast(Me._cellElements(0), CellUIElement)
-			Dim lastCellElem As CellUIElement = DirectCast(Me._cellElements(Me._cellElements.Count - 1), CellUIElement)
 		End If
 
 		If firstCellElem IsNot Nothing AndAlso firstRowElem IsNot Nothing AndAlso lastRowElem IsNot Nothing Then
@@ -612,7 +611,7 @@ Public Class MergedCellUIElement
 	Protected Overrides Sub DrawChildElements(ByRef drawParams As UIElementDrawParams)
 		Dim currentMergedCell As MergedCell = Me.MergedCell, selectedRegion As Region = If(currentMergedCell Is Nothing, Nothing, Me.CalculateSelectedRegion())
 
-		' Since the region of selected cells is empty, draw normally with the CellAppearance.
+		' With no partial selection there is no selected region: draw normally with the cached appearance.
 		If selectedRegion Is Nothing Then MyBase.DrawChildElements(drawParams) : Return
 
 		' Initialize variables that we need to keep track of.
@@ -628,26 +627,26 @@ Public Class MergedCellUIElement
 
 			' Next paint with the selected appearance within whatever area is remaining in the ClipRegion
 			' (which will be just the area for the selected cells).
-			Dim editCellAppData As New AppearanceData
-			Dim editCellProps As AppearancePropFlags = CType(10940514307L, AppearancePropFlags)
-			currentMergedCell.ResolveAppearance(editCellAppData, editCellProps, True)
+			Dim selectedAppData As New AppearanceData
+			Dim selectedProps As AppearancePropFlags = CType(10940514307L, AppearancePropFlags)
+			currentMergedCell.ResolveAppearance(selectedAppData, selectedProps, True)
 
 			' Set the requestedProps to the opposite of the unmergable properties.
-			editCellProps = editCellProps Xor CType(6239354876L, AppearancePropFlags)
+			selectedProps = selectedProps Xor CType(6239354876L, AppearancePropFlags)
 
 			' Need to temporarily set our appearance to the selected appearance so that
 			' Border3DSides are drawn properly, and the drawing hook draw properly.
-			AppearanceData.Merge(editCellAppData, drawParams.AppearanceData, editCellProps)
+			AppearanceData.Merge(selectedAppData, drawParams.AppearanceData, selectedProps)
 			' The selected appearance replaces the draw params for the second pass so borders
 			' and draw hooks see it.
-			drawParams.AppearanceData = editCellAppData
+			drawParams.AppearanceData = selectedAppData
 
 			' Save the cached app data.
 			Dim origCachedAppData As AppearanceData = Me.cachedAppData
 			' Child elements resolve their appearance through ResolveAppearance, so swapping
 			' the cache makes them draw selected during the second pass. It is put back after
 			' that pass.
-			Me.cachedAppData = editCellAppData
+			Me.cachedAppData = selectedAppData
 
 			If initialClipRegion IsNot Nothing Then
 				' The selected region is limited to the existing clip, or to this element's
@@ -777,7 +776,7 @@ End Class
 ''' third.
 ''' </summary>
 Friend Class OrderedGroupColLevels
-	' Local variables
+	' Fields
 	Private _levels As ArrayList = Nothing
 	Private _levelCount As Integer = -1
 
@@ -957,7 +956,7 @@ End Class
 ''' position is found, and they are reinserted there.
 ''' </summary>
 Friend Class OrderedDropColumns
-	' Local variables
+	' Fields
 	Private _valid As Boolean
 	Private _dropLocation As DropLocation
 	Private dropGroupHeader As GroupHeader = Nothing
@@ -1007,8 +1006,8 @@ Friend Class OrderedDropColumns
 		' Cycle the columns looking for the first matching the colheader passed
 		' and return the position info for the first occurrence.
 		'
-		posInfo.Level = CShort(-1)
-		posInfo.VisiblePos = CShort(-1)
+		posInfo.Level = -1
+		posInfo.VisiblePos = -1
 		posInfo.Group = Nothing
 
 		For level As Integer = 0 To Me.groupColLevels.LevelCount - 1
@@ -1108,7 +1107,7 @@ Friend Class OrderedDropColumns
 				posInfo.VisiblePos = 0
 
 				If dropLocationInfo.IsDropTargetGroup Then
-					posInfo.Level = CShort(0)
+					posInfo.Level = 0
 				ElseIf dropLocationInfo.IsDropTargetEmptyLevel Then
 					posInfo.Level = CShort(dropLocationInfo.Level)
 				End If

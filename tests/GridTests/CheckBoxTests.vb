@@ -38,9 +38,9 @@ Public Class CheckBoxTests
 	End Function
 	#End Region 'Helpers
 
-	#Region "Jobs"
+	#Region "Features"
 	<Fact>
-	Public Sub G3_ClickOnTheSecondRowOfAMergedCheckRunEditsAndTogglesThatCell()
+	Public Sub ClickOnTheSecondRowOfAMergedCheckRunEditsAndTogglesThatCell()
 		Dim grid As UltraGrid = CreateGrid(False)
 		Dim cell As UltraGridCell = grid.Rows(1).Cells(Column(grid, "Done"))
 		Dim point As Point = CenterOf(grid, 1, "Done")
@@ -66,7 +66,7 @@ Public Class CheckBoxTests
 		Assert.True(cell.IsInEditMode)
 		Assert.Null(CellElement(grid, grid.Rows(1), "Done").MergedCellElement)
 	End Sub
-	#End Region 'Jobs
+	#End Region 'Features
 
 	#Region "Rules"
 	<Fact>

@@ -64,9 +64,9 @@ Public Class GroupDropTests
 	End Sub
 	#End Region 'Helpers
 
-	#Region "Jobs"
+	#Region "Features"
 	<Fact>
-	Public Sub G4_DraggingAHeaderOntoTheRightHalfOfAnotherPutsItsColumnAfterIt()
+	Public Sub DraggingAHeaderOntoTheRightHalfOfAnotherPutsItsColumnAfterIt()
 		Dim grid As UltraGrid = CreateGrid()
 		Drag(grid, "A", RightHalf(HeaderRect(grid, "B")))
 
@@ -76,7 +76,7 @@ Public Class GroupDropTests
 		Assert.Equal(HeaderRect(grid, "B").Right - 1, HeaderRect(grid, "A").X)
 		Assert.Equal(HeaderRect(grid, "A").X, CellRect(grid, "A").X)
 	End Sub
-	#End Region 'Jobs
+	#End Region 'Features
 
 	#Region "Rules"
 	<Fact>

@@ -52,9 +52,9 @@ Public Class MergedCellTests
 	End Sub
 	#End Region 'Helpers
 
-	#Region "Jobs"
+	#Region "Features"
 	<Fact>
-	Public Sub G1_MergedRunGetsOneElementOverItsRowsWithTheStartRowsValue()
+	Public Sub MergedRunGetsOneElementOverItsRowsWithTheStartRowsValue()
 		Dim grid As UltraGrid = CreateGrid()
 		Dim elements As List(Of MergedCellUIElement) = MergedElements(grid, "City")
 
@@ -79,7 +79,7 @@ Public Class MergedCellTests
 	End Sub
 
 	<Fact>
-	Public Sub G1_ImageValueIsDrawnWithTheLayoutsImageRenderer()
+	Public Sub ImageValueIsDrawnWithTheLayoutsImageRenderer()
 		Dim table As New DataTable
 		table.Columns.Add("Photo", GetType(Object))
 		Dim image As New Bitmap(8, 8)
@@ -95,7 +95,7 @@ Public Class MergedCellTests
 	End Sub
 
 	<Fact>
-	Public Sub G2_PartlySelectedRunPaintsTheSelectedRowsPartSelected()
+	Public Sub PartlySelectedRunPaintsTheSelectedRowsPartSelected()
 		Dim grid As UltraGrid = CreateGrid()
 		grid.Rows(1).Selected = True
 		Dim bmp As Bitmap = Render(grid)
@@ -115,7 +115,7 @@ Public Class MergedCellTests
 	End Sub
 
 	<Fact>
-	Public Sub G2_ClickOnAMergedCellActivatesTheCellUnderTheMouseAndItGetsTheFocusRect()
+	Public Sub ClickOnAMergedCellActivatesTheCellUnderTheMouseAndItGetsTheFocusRect()
 		Dim grid As UltraGrid = CreateGrid()
 		Dim cellElem As CellUIElement = CellElement(grid, grid.Rows(2), "City")
 		Dim r As Rectangle = cellElem.Rect
@@ -131,7 +131,7 @@ Public Class MergedCellTests
 	End Sub
 
 	<Fact>
-	Public Sub G5_PublicElementAnswersForTheMerge()
+	Public Sub PublicElementAnswersForTheMerge()
 		Dim grid As UltraGrid = CreateGrid()
 		Dim city As UltraGridColumn = Column(grid, "City")
 		Dim area As DataAreaUIElement = DataArea(grid)
@@ -156,7 +156,7 @@ Public Class MergedCellTests
 		Assert.True(berlin.Contains(New Point(r.X + 5, r.Bottom - 5), False))
 		Assert.False(berlin.Contains(New Point(r.X + 5, r.Bottom + 5), False))
 	End Sub
-	#End Region 'Jobs
+	#End Region 'Features
 
 	#Region "Rules"
 	<Fact>

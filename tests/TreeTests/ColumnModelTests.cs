@@ -22,7 +22,7 @@ using Xunit;
 
 namespace TreeTests
 {
-	// Jobs T1-T5 and T10 (the column model) and the rules they rest on.
+	// The column model and the rules it rests on.
 	public class ColumnModelTests
 	{
 		#region Helpers
@@ -90,7 +90,7 @@ namespace TreeTests
 
 		#endregion Helpers
 
-		#region T1 Column settings
+		#region Column settings
 
 		// Each settable property: a non-default value, raised under the PropertyIds of the same name.
 		public static IEnumerable<object[]> SettingsValues()
@@ -120,7 +120,7 @@ namespace TreeTests
 
 		[Theory]
 		[MemberData( nameof( SettingsValues ) )]
-		public void T1_SettingsPropertySetsRaisesResetsAndReportsShouldSerialize( string name, object value )
+		public void SettingsPropertySetsRaisesResetsAndReportsShouldSerialize( string name, object value )
 		{
 			UltraTreeColumnSettings settings = new UltraTree().ColumnSettings;
 			PropertyDescriptor prop = TypeDescriptor.GetProperties( settings )[ name ];
@@ -145,7 +145,7 @@ namespace TreeTests
 		}
 
 		[Fact]
-		public void T1_SettingsAppearanceAndResetOfEverything()
+		public void SettingsAppearanceAndResetOfEverything()
 		{
 			UltraTreeColumnSettings settings = new UltraTree().ColumnSettings;
 			List<PropChangeInfo> changes = Listen( settings );
@@ -179,12 +179,12 @@ namespace TreeTests
 			Assert.Equal( Keys.Shift, settings.MultiSortModifierKey );
 		}
 
-		#endregion T1 Column settings
+		#endregion Column settings
 
-		#region T2 Column sets and columns
+		#region Column sets and columns
 
 		[Fact]
-		public void T2_ColumnSetsColumnsAndNodeTextColumn()
+		public void ColumnSetsColumnsAndNodeTextColumn()
 		{
 			UltraTree tree = new UltraTree();
 			UltraTreeColumnSettings settings = tree.ColumnSettings;
@@ -328,9 +328,9 @@ namespace TreeTests
 			Assert.True( adjustable.SupportsUpDownAdjustmentsFromPoint( Point.Empty, false ) );
 		}
 
-		#endregion T2 Column sets and columns
+		#endregion Column sets and columns
 
-		#region T3 Persistence
+		#region Persistence
 
 		public static IEnumerable<object[]> Formatters()
 		{
@@ -340,7 +340,7 @@ namespace TreeTests
 
 		[Theory]
 		[MemberData( nameof( Formatters ) )]
-		public void T3_SettingsSurviveAFormatterRoundTrip( IFormatter formatter )
+		public void SettingsSurviveAFormatterRoundTrip( IFormatter formatter )
 		{
 			UltraTree tree = new UltraTree();
 			UltraTreeColumnSettings settings = tree.ColumnSettings;
@@ -405,12 +405,12 @@ namespace TreeTests
 			Assert.Same( shared2, a2.ColumnHeaderAppearance );
 		}
 
-		#endregion T3 Persistence
+		#endregion Persistence
 
-		#region T4 Design time
+		#region Design time
 
 		[Fact]
-		public void T4_TypeConvertersGiveInstanceDescriptors()
+		public void TypeConvertersGiveInstanceDescriptors()
 		{
 			UltraTreeColumnSet set = new UltraTreeColumnSet();
 			UltraTreeNodeColumn column = set.Columns.Add( "c" );
@@ -430,7 +430,7 @@ namespace TreeTests
 		}
 
 		[Fact]
-		public void T4_DropDownEditorsPickRootColumnSetAndNodeTextColumn()
+		public void DropDownEditorsPickRootColumnSetAndNodeTextColumn()
 		{
 			UltraTreeColumnSettings settings = new UltraTree().ColumnSettings;
 			settings.ColumnSets.Add( "A" );
@@ -450,7 +450,7 @@ namespace TreeTests
 		}
 
 		[Fact]
-		public void T4_ColumnSetsCollectionEditorAddsNewSetsToTheTree()
+		public void ColumnSetsCollectionEditorAddsNewSetsToTheTree()
 		{
 			UltraTree tree = new UltraTree();
 			ColumnSetsCollection sets = tree.ColumnSettings.ColumnSets;
@@ -469,7 +469,7 @@ namespace TreeTests
 		}
 
 		[Fact]
-		public void T4_DescriptionsAndCategoriesComeFromTheResources()
+		public void DescriptionsAndCategoriesComeFromTheResources()
 		{
 			int described = 0;
 
@@ -490,9 +490,9 @@ namespace TreeTests
 			Assert.Equal( "Appearance", TypeDescriptor.GetProperties( typeof( UltraTreeNodeColumn ) )[ "CellAppearance" ].Category );
 		}
 
-		#endregion T4 Design time
+		#endregion Design time
 
-		#region T5 FromDataSource
+		#region FromDataSource
 
 		public class Person
 		{
@@ -501,7 +501,7 @@ namespace TreeTests
 		}
 
 		[Fact]
-		public void T5_FromDataSourceGivesOneColumnPerField()
+		public void FromDataSourceGivesOneColumnPerField()
 		{
 			DataTable table = new DataTable();
 			table.Columns.Add( "Id", typeof( int ) );
@@ -518,12 +518,12 @@ namespace TreeTests
 			Assert.Equal( typeof( int ), fromList.Columns[ 1 ].DataType );
 		}
 
-		#endregion T5 FromDataSource
+		#endregion FromDataSource
 
-		#region T10 Editor control and value list by name
+		#region Editor control and value list by name
 
 		[Fact]
-		public void T10_DeserializedColumnFindsEditorControlAndValueListByNameOnceTheTreeIsInitialized()
+		public void DeserializedColumnFindsEditorControlAndValueListByNameOnceTheTreeIsInitialized()
 		{
 			using ( Form form = new Form() )
 			{
@@ -582,6 +582,6 @@ namespace TreeTests
 			}
 		}
 
-		#endregion T10 Editor control and value list by name
+		#endregion Editor control and value list by name
 	}
 }

@@ -221,7 +221,7 @@ namespace TreeTests
 			Assert.False( item.IsSelectable );
 		}
 
-		#region Slips
+		#region Regressions
 
 		// AutoSizeMode says how calls to PerformAutoResize size the column: None leaves it alone.
 		[Fact]
@@ -268,7 +268,7 @@ namespace TreeTests
 			public EmbeddableEditorBase Editor { get { return null; } }
 		}
 
-		#endregion Slips
+		#endregion Regressions
 
 		// A header element of the base library: a UIElement whose context is the column.
 		private class HeaderElement : UIElement
